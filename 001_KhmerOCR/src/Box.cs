@@ -36,6 +36,124 @@ public class Box : IDisposable
     }
 
     /// <summary>
+    /// Deep copy: the rows are allocated anew, so disposing either box leaves the other intact.
+    /// </summary>
+    public unsafe Box(Box source)
+    {
+        this.Height = source.Height;
+        this.Width = source.Width;
+        this.origX1 = source.origX1;
+        this.origX2 = source.origX2;
+        this.origY1 = source.origY1;
+        this.origY2 = source.origY2;
+        this.X1 = source.X1;
+        this.X2 = source.X2;
+        this.Y1 = source.Y1;
+        this.Y2 = source.Y2;
+        this.filled = source.filled;
+        this.Allocate();
+        for (int row = 0; row < this.Height; row++)
+        {
+            for (int col = 0; col < this.Width; col++)
+            {
+                this.Data[row][col] = source.Data[row][col];
+            }
+        }
+    }
+
+    /// <summary>
+    /// Allocates Height rows of Width cells, all false, the way FreeData releases them.
+    /// </summary>
+    private unsafe void Allocate()
+    {
+        this.Data = (bool**)Marshal.AllocHGlobal(Math.Max(this.Height, 1) * sizeof(bool*)).ToPointer();
+        for (int row = 0; row < this.Height; row++)
+        {
+            this.Data[row] = (bool*)Marshal.AllocHGlobal(Math.Max(this.Width, 1)).ToPointer();
+            for (int col = 0; col < this.Width; col++)
+            {
+                this.Data[row][col] = false;
+            }
+        }
+    }
+
+    /// <summary>
+    /// Drops the old rows and takes the bounds x1 &lt;= row &lt; x2, y1 &lt;= col &lt; y2 as both
+    /// the current and the original place.
+    /// </summary>
+    private unsafe void Resize(int x1, int x2, int y1, int y2)
+    {
+        if (this.Data != null)
+        {
+            this.FreeData();
+        }
+        this.Height = x2 - x1;
+        this.Width = y2 - y1;
+        this.X1 = x1;
+        this.X2 = x2;
+        this.Y1 = y1;
+        this.Y2 = y2;
+        this.SetOrigLocation(x1, x2, y1, y2);
+        this.Allocate();
+        this.filled = true;
+    }
+
+    /// <summary>
+    /// Copies rows x1 to x2 - 1 and columns y1 to y2 - 1 of a larger image. Rows above the image
+    /// (x1 = -1 when ink starts on its first row) stay blank.
+    /// </summary>
+    public unsafe void SetData(bool** source, int x1, int x2, int y1, int y2)
+    {
+        this.Resize(x1, x2, y1, y2);
+        for (int row = Math.Max(0, -x1); row < this.Height; row++)
+        {
+            for (int col = 0; col < this.Width; col++)
+            {
+                this.Data[row][col] = source[x1 + row][y1 + col];
+            }
+        }
+    }
+
+    /// <summary>
+    /// Sets the cells of rows top to bottom - 1 and columns left to right - 1 whose label is
+    /// region; every other cell stays blank.
+    /// </summary>
+    public unsafe void SetData(int[,] labels, int region, int top, int bottom, int left, int right)
+    {
+        this.Resize(top, bottom, left, right);
+        for (int row = 0; row < this.Height; row++)
+        {
+            for (int col = 0; col < this.Width; col++)
+            {
+                this.Data[row][col] = labels[top + row, left + col] == region;
+            }
+        }
+    }
+
+    /// <summary>
+    /// False outside the box, so neighbours of an edge pixel read as blank.
+    /// </summary>
+    [return: MarshalAs(UnmanagedType.U1)]
+    public unsafe bool GetPixel(int row, int col)
+    {
+        if (row < 0 || col < 0 || row >= this.Height || col >= this.Width)
+        {
+            return false;
+        }
+        return this.Data[row][col];
+    }
+
+    public void MakeFile(string FileName, string FileType)
+    {
+        throw new NotImplementedException();
+    }
+
+    public unsafe void Reset(int row, int col)
+    {
+        this.Data[row][col] = false;
+    }
+
+    /// <summary>
     /// Frees every row before the row array. Height must still equal the number of rows allocated.
     /// </summary>
     private unsafe void FreeData()

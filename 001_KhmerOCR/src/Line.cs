@@ -258,6 +258,37 @@ public class Line : IDisposable
     }
 
     /// <summary>
+    /// Labels the line, then cuts one character box per labelled region. Columns are scanned from
+    /// the left, so the boxes come in reading order, by each region's first column. Returns the
+    /// number of characters.
+    /// </summary>
+    public int Segment()
+    {
+        this.Labeling();
+        this.characterData = new Box[0];
+        System.Collections.Hashtable seen = new System.Collections.Hashtable();
+        for (int col = 0; col < this.Data.GetWidth(); col++)
+        {
+            for (int row = 0; row < this.Data.GetHeight(); row++)
+            {
+                int label = this.Labels[row, col];
+                if (label != 0 && !seen.ContainsKey(label))
+                {
+                    seen.Add(label, label);
+                    Box region = this.GetRegion(row, col, label);
+                    if (region != null)
+                    {
+                        Array.Resize(ref this.characterData, this.characterData.Length + 1);
+                        this.characterData[this.characterData.Length - 1] = region;
+                    }
+                }
+            }
+        }
+        this.numOfCharacter = this.characterData.Length;
+        return this.numOfCharacter;
+    }
+
+    /// <summary>
     /// Exchange sort on Y1. Order 1 sorts descending, 0 ascending, and any other value leaves the
     /// order unchanged. IDs are swapped together with the boxes so each ID stays with its
     /// character. The ascending branch loops over IDs.Length, so IDs must not be longer than

@@ -1,0 +1,8 @@
+using System.Windows.Forms;
+
+namespace KhmerOCR
+{
+    public class frmAbout : Form
+    {
+    }
+}
