@@ -1,4 +1,5 @@
 using System;
+using System.IO;
 using System.Runtime.InteropServices;
 
 /// <summary>
@@ -143,9 +144,80 @@ public class Box : IDisposable
         return this.Data[row][col];
     }
 
-    public void MakeFile(string FileName, string FileType)
+    /// <summary>
+    /// Writes the box as a 1-bit Windows bitmap when FileType is "BMP"; any other type writes
+    /// nothing. Rows are packed as Page.ToBYTEArray packs them: bottom-up, a 1 bit for each cell
+    /// that is not set.
+    /// </summary>
+    public unsafe void MakeFile(string FileName, string FileType)
     {
-        throw new NotImplementedException();
+        if (string.Compare(FileType, "BMP", true) != 0)
+        {
+            return;
+        }
+        int stride = Box.RowBytes(this.Width);
+        byte[] rows = new byte[stride * this.Height];
+        for (int row = 0; row < this.Height; row++)
+        {
+            int offset = (this.Height - 1 - row) * stride;
+            for (int col = 0; col < stride * 8; col++)
+            {
+                if (!this.GetPixel(row, col))
+                {
+                    rows[offset + col / 8] |= (byte)(0x80 >> (col % 8));
+                }
+            }
+        }
+        fixed (byte* packed = rows)
+        {
+            Box.WriteMonochromeBMP(FileName, this.Width, this.Height, packed);
+        }
+    }
+
+    /// <summary>
+    /// Bytes in one row of a 1-bit bitmap: one bit per pixel, padded to a multiple of 4 bytes.
+    /// </summary>
+    internal static int RowBytes(int width)
+    {
+        return ((width + 31) / 32) * 4;
+    }
+
+    /// <summary>
+    /// Writes a 1-bit Windows bitmap (Box.MakeFile, Page.MakeFile). rows holds height rows of
+    /// RowBytes(width) bytes, bottom-up; palette index 0 is black (ink), index 1 white.
+    /// </summary>
+    internal static unsafe void WriteMonochromeBMP(string fileName, int width, int height, byte* rows)
+    {
+        int imageSize = Box.RowBytes(width) * height;
+        int offset = 14 + 40 + 8;
+        using (BinaryWriter writer = new BinaryWriter(new FileStream(fileName, FileMode.Create, FileAccess.Write)))
+        {
+            // BITMAPFILEHEADER
+            writer.Write((byte)'B');
+            writer.Write((byte)'M');
+            writer.Write(offset + imageSize);
+            writer.Write(0);
+            writer.Write(offset);
+            // BITMAPINFOHEADER: positive height, so the rows are stored bottom-up
+            writer.Write(40);
+            writer.Write(width);
+            writer.Write(height);
+            writer.Write((short)1);
+            writer.Write((short)1);
+            writer.Write(0);
+            writer.Write(imageSize);
+            writer.Write(2835);
+            writer.Write(2835);
+            writer.Write(2);
+            writer.Write(2);
+            // Palette: black, then white (blue, green, red, reserved)
+            writer.Write(0x00000000);
+            writer.Write(0x00FFFFFF);
+            for (int i = 0; i < imageSize; i++)
+            {
+                writer.Write(rows[i]);
+            }
+        }
     }
 
     public unsafe void Reset(int row, int col)

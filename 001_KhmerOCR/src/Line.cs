@@ -52,6 +52,45 @@ public class Line : IDisposable
         return sum;
     }
 
+    /// <summary>
+    /// Feature vectors of character num, one per frame of FrameSizeX rows by FrameSizeY columns
+    /// taken from left to right (CalculateFrames gives the count). The pad rows are split above
+    /// and below the character, the odd row below, so a negative pad crops it evenly; columns past
+    /// its width in the last frame are blank. A vector holds the DCT coefficients (h, w) for h
+    /// below 6 and w below 3, in that order: 18 values.
+    /// </summary>
+    public unsafe float[][] GetFeatureVectors(int num)
+    {
+        const int dctRows = 6;
+        const int dctColumns = 3;
+        Box character = this.characterData[num];
+        int pad;
+        int frames = this.CalculateFrames(character.GetHeight(), character.GetWidth(), this.FrameSizeX, this.FrameSizeY, &pad);
+        int top = pad / 2;
+        float[][] vectors = new float[frames][];
+        float[,] dctData = new float[this.FrameSizeX, this.FrameSizeY];
+        for (int frame = 0; frame < frames; frame++)
+        {
+            for (int row = 0; row < this.FrameSizeX; row++)
+            {
+                for (int col = 0; col < this.FrameSizeY; col++)
+                {
+                    dctData[row, col] = character.GetPixel(row - top, (frame * this.FrameSizeY) + col) ? 1f : 0f;
+                }
+            }
+            float[] vector = new float[dctRows * dctColumns];
+            for (int h = 0; h < dctRows; h++)
+            {
+                for (int w = 0; w < dctColumns; w++)
+                {
+                    vector[(h * dctColumns) + w] = this.ComputeDct(dctData, h, w, this.FrameSizeX, this.FrameSizeY);
+                }
+            }
+            vectors[frame] = vector;
+        }
+        return vectors;
+    }
+
     public Line(int FrameSizeX, int FrameSizeY)
     {
         this.Labels = null;

@@ -6,24 +6,221 @@ using System.Windows.Forms;
 public partial class Page
 {
 	// == image (issue 5) ==
-	protected int ReadMonochromeBMP() {
-		throw new NotImplementedException();
+	/// <summary>
+	/// Reads the 1-bit Windows bitmap named by FileName into Data, Width and Height. Returns 1 when
+	/// the page is read and 0 when the file is missing, unreadable or not an uncompressed 1-bit
+	/// bitmap. Rows are stored bottom-up (top-down for a negative height), padded to 4 bytes; the
+	/// darker palette entry is ink.
+	/// </summary>
+	protected unsafe int ReadMonochromeBMP() {
+
+		byte[] file;
+		try {
+			file = File.ReadAllBytes(Marshal.PtrToStringAnsi((IntPtr) this.FileName));
+		}
+		catch (IOException) {
+			return 0;
+		}
+		catch (UnauthorizedAccessException) {
+			return 0;
+		}
+
+		if (file.Length < 54 || file[0] != 'B' || file[1] != 'M') {
+			return 0;
+		}
+		int offset = BitConverter.ToInt32(file, 10);
+		int headerSize = BitConverter.ToInt32(file, 14);
+		int width = BitConverter.ToInt32(file, 18);
+		int height = BitConverter.ToInt32(file, 22);
+		int bitCount = BitConverter.ToInt16(file, 28);
+		int compression = BitConverter.ToInt32(file, 30);
+		int rows = Math.Abs(height);
+		int stride = Box.RowBytes(width);
+		int palette = 14 + headerSize;
+		if (headerSize < 40 || bitCount != 1 || compression != 0 || width <= 0 || rows == 0
+			|| palette + 8 > file.Length || offset < 0 || (long) offset + (long) stride * rows > file.Length) {
+			return 0;
+		}
+
+		// Palette entries are blue, green, red, reserved; the darker of the two is ink.
+		int ink = (file[palette] + file[palette + 1] + file[palette + 2]
+			<= file[palette + 4] + file[palette + 5] + file[palette + 6]) ? 0 : 1;
+
+		int[,] grid = new int[rows, width];
+		for (int row = 0; row < rows; row++) {
+			int start = offset + stride * (height > 0 ? rows - 1 - row : row);
+			for (int col = 0; col < width; col++) {
+				int bit = (file[start + col / 8] >> (7 - col % 8)) & 1;
+				grid[row, col] = (bit == ink) ? 1 : 0;
+			}
+		}
+
+		this.Width = width;
+		this.Height = rows;
+		this.Data.SetData(grid, 1, 0, rows, 0, width);
+		return 1;
 	}
 
+	/// <summary>
+	/// Removes lone specks, ink pixels with no ink among their eight neighbours, and clears the
+	/// page's outer frame, so every line cut later has blank borders (Line.Labeling,
+	/// Line.GetRegion). Then the margins are found and cleared.
+	/// </summary>
 	public void Clean() {
-		throw new NotImplementedException();
+
+		for (int row = 0; row < this.Height; row++) {
+			for (int col = 0; col < this.Width; col++) {
+				if (row == 0 || col == 0 || row == this.Height - 1 || col == this.Width - 1) {
+					this.Data.Reset(row, col);
+				}
+				else if (this.Data.GetPixel(row, col)) {
+					// Removing a lone speck changes no other pixel's neighbourhood, so one pass
+					// in place is enough.
+					int ink = 0;
+					for (int r = row - 1; r <= row + 1; r++) {
+						for (int c = col - 1; c <= col + 1; c++) {
+							if (this.Data.GetPixel(r, c)) {
+								ink++;
+							}
+						}
+					}
+					if (ink == 1) {
+						this.Data.Reset(row, col);
+					}
+				}
+			}
+		}
+
+		this.NoiseIsSmoothed = true;
+		this.IdentifyTextMargin();
+		this.RemoveNoiseFromMargin();
 	}
 
+	/// <summary>
+	/// Writes the page as a 1-bit bitmap when fileType is "BMP", with the rows of ToBYTEArray and
+	/// a palette of black (index 0) and white (index 1).
+	/// </summary>
 	public unsafe void MakeFile(sbyte* fileName, string fileType) {
-		throw new NotImplementedException();
+
+		if (string.Compare(fileType, "BMP", true) != 0) {
+			return;
+		}
+		byte* rows = this.ToBYTEArray();
+		try {
+			Box.WriteMonochromeBMP(Marshal.PtrToStringAnsi((IntPtr) fileName), this.Width, this.Height, rows);
+		}
+		finally {
+			Marshal.FreeHGlobal((IntPtr) rows);
+		}
 	}
 
 	// == recognition (issue 6) ==
+	/// <summary>
+	/// Writes the feature vectors of every character, line by line, as one HTK parameter file
+	/// under Recognizers\Data, lists them in reading order in Recognizers\Data\List.scp, runs
+	/// HVite on that list and maps its result into FullText. Segment and every SegmentCharacter
+	/// must have run, and SetProgressHandler must have been called. A stop signal ends the
+	/// extraction: only the characters written so far are recognised and mapped.
+	/// </summary>
 	public void Recognize() {
-		throw new NotImplementedException();
+
+		string dataPath = Application.StartupPath + "\\Recognizers\\Data";
+		string listFile = dataPath + "\\List.scp";
+		int total = 0;
+		int done = 0;
+		int i;
+		int j;
+		bool stopped = false;
+
+		FullText = "";
+		Directory.CreateDirectory(dataPath);
+		Directory.CreateDirectory(Application.StartupPath + "\\Recognizers\\HTK\\Lab");
+
+		for (i = 0; i < numberOfLines; i++) {
+			total += lineData[i].GetNumberOfCharacter();
+		}
+
+		StreamWriter list = new StreamWriter(listFile);
+		for (i = 0; i < numberOfLines && !stopped; i++) {
+			for (j = 0; j < lineData[i].GetNumberOfCharacter(); j++) {
+				Page.mutex.WaitOne();
+				stopped = (Stop == "True");
+				Page.mutex.ReleaseMutex();
+				if (stopped) {
+					break;
+				}
+				string file = dataPath + "\\" + done.ToString("D5") + ".fea";
+				WriteParameterFile(file, lineData[i].GetFeatureVectors(j));
+				list.WriteLine(file);
+				done++;
+				ProgressWorker.ReportProgress(done * 100 / total);
+			}
+		}
+		list.Close();
+
+		if (done > 0) {
+			CallHVite(Application.StartupPath + "\\Recognizers\\HTK", listFile);
+			Mapping();
+		}
 	}
 
+	/// <summary>
+	/// HTK parameter file: a big-endian header (sample count, sample period of 10 ms in 100 ns
+	/// units, bytes per sample, parameter kind USER = 9), then the samples as big-endian floats.
+	/// </summary>
+	private static void WriteParameterFile(string file, float[][] vectors) {
+
+		int size = (vectors.Length > 0) ? vectors[0].Length * 4 : 0;
+		BinaryWriter writer = new BinaryWriter(new FileStream(file, FileMode.Create, FileAccess.Write));
+		byte[] header = new byte[12];
+		byte[] bytes = BitConverter.GetBytes(vectors.Length);
+		Array.Reverse(bytes);
+		Array.Copy(bytes, 0, header, 0, 4);
+		bytes = BitConverter.GetBytes(100000);
+		Array.Reverse(bytes);
+		Array.Copy(bytes, 0, header, 4, 4);
+		header[8] = (byte) (size >> 8);
+		header[9] = (byte) size;
+		header[10] = 0;
+		header[11] = 9;
+		writer.Write(header);
+		for (int i = 0; i < vectors.Length; i++) {
+			for (int k = 0; k < vectors[i].Length; k++) {
+				bytes = BitConverter.GetBytes(vectors[i][k]);
+				Array.Reverse(bytes);
+				writer.Write(bytes);
+			}
+		}
+		writer.Close();
+	}
+
+	/// <summary>
+	/// Reads a master label file as HVite writes it: "#!MLF!#", then for each parameter file a
+	/// quoted name line, its label lines and ".". A label line is "start end label [score]" or
+	/// just "label"; the labels are returned in file order.
+	/// </summary>
 	protected string[] GetID(string path) {
-		throw new NotImplementedException();
+
+		System.Collections.ArrayList IDs = new System.Collections.ArrayList();
+		StreamReader reader = new StreamReader(path);
+		string line;
+		double time;
+
+		while ((line = reader.ReadLine()) != null) {
+			line = line.Trim();
+			if (line.Length == 0 || line == "#!MLF!#" || line == "." || line.StartsWith("\"")) {
+				continue;
+			}
+			string[] fields = line.Split(new char[] { ' ', '\t' }, StringSplitOptions.RemoveEmptyEntries);
+			if (fields.Length >= 3 && double.TryParse(fields[0], System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out time)) {
+				IDs.Add(fields[2]);
+			}
+			else {
+				IDs.Add(fields[0]);
+			}
+		}
+		reader.Close();
+
+		return (string[]) IDs.ToArray(typeof(string));
 	}
 }

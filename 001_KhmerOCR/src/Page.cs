@@ -476,7 +476,7 @@ public partial class Page : IDisposable {
 							}
 						}
 
-						if (!bPostProcess) {
+						if (!bPostProcess || string.Compare(ID, arVal[1]) != 0) {
 							break;
 						}
 						else {
@@ -505,7 +505,7 @@ public partial class Page : IDisposable {
 						}
 					}
 
-					if (!bPostProcess) {
+					if (!bPostProcess || string.Compare(ID, arVal[1]) != 0) {
 						break;
 					}
 					else {
@@ -613,8 +613,8 @@ public partial class Page : IDisposable {
 							int y1 = LineData.GetCharacterData(k).GetY1();
 							int y2 = LineData.GetCharacterData(k).GetY2();
 							int i2 = k - 1;
-							int y3 = LineData.GetCharacterData(i2).GetY1();
-							int y4 = LineData.GetCharacterData(i2).GetY2();
+							int y3 = (i2 >= 0) ? LineData.GetCharacterData(i2).GetY1() : 0;
+							int y4 = (i2 >= 0) ? LineData.GetCharacterData(i2).GetY2() : 0;
 							bool flag = false;
 
 							for (int j = y1; (j < y2) && !flag; j++) {
@@ -1193,7 +1193,7 @@ public partial class Page : IDisposable {
 			int num = 0;
 			int num3 = Width;
 			if (0 < num3) {
-				int* num4 = HeightIntensity;
+				int* num4 = WidthIntensity;
 				do {
 					int num5 = *num4;
 					if (num5 == 0) {
@@ -1216,7 +1216,7 @@ public partial class Page : IDisposable {
 			num = 0;
 			i = num3 - 1;
 			if (i > 0) {
-				int* ni2 = (int*)((byte*)HeightIntensity + (i * 4));
+				int* ni2 = (int*)((byte*)WidthIntensity + (i * 4));
 				do {
 					int ss = *ni2;
 					if (ss == 0) {
@@ -1240,7 +1240,7 @@ public partial class Page : IDisposable {
 			i = 0;
 			int num6 = Height;
 			if (0 < num6) {
-				int* num7 = WidthIntensity;
+				int* num7 = HeightIntensity;
 				do {
 					int num8 = *num7;
 					if (num8 == 0) {
@@ -1263,7 +1263,7 @@ public partial class Page : IDisposable {
 			num = 0;
 			for (i = num6 - 1; i > 0; i--)
 			{
-				num2 = WidthIntensity[i];
+				num2 = HeightIntensity[i];
 				if (num2 == 0) {
 					num = 0;
 				}

@@ -313,9 +313,9 @@ Public Class AcledaEngine
                                     If i < str.Length - 1 Then
                                         i += 1
                                         lastUni = eng.getUnicode(str.Chars(i))
-                                        If nxt2Uni.type = KhmerScriptSet.EAST_SUBSCRIPT OrElse nxt2Uni.type = KhmerScriptSet.SOUTH_SUBSCRIPT _
-                                            OrElse nxt2Uni.type = KhmerScriptSet.EAST_VOWEL OrElse nxt2Uni.type = KhmerScriptSet.SOUTH_VOWEL _
-                                            OrElse nxt2Uni.type = KhmerScriptSet.NORTH_VOWEL Then
+                                        If lastUni.type = KhmerScriptSet.EAST_SUBSCRIPT OrElse lastUni.type = KhmerScriptSet.SOUTH_SUBSCRIPT _
+                                            OrElse lastUni.type = KhmerScriptSet.EAST_VOWEL OrElse lastUni.type = KhmerScriptSet.SOUTH_VOWEL _
+                                            OrElse lastUni.type = KhmerScriptSet.NORTH_VOWEL Then
                                             i -= 2
                                             Return New UnicodeWithType(ConsonantSet.NYO, KhmerScriptSet.CONSONANT_MUUSIKATOAN)
                                         Else

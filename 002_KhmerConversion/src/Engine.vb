@@ -69,6 +69,11 @@ Public Class Engine
         End Try
     End Function
 
+    ' Function: getUnicode for a font character
+    Public Function getUnicode(ByVal ch As Char) As UnicodeWithType
+        Return getUnicode(AscW(ch))
+    End Function
+
     ' Function: check whether it is plc file
     Public Function checkHeader(ByVal fileName As String) As Boolean
         Dim txt As String = ""

@@ -275,7 +275,7 @@ Public Class FKEngine
                                         'just check the next char only
                                         i += 1
                                         Dim uNext As UnicodeWithType = Me.eng.getUnicode(AscW(str.Chars(i)))
-                                        If uni.type = KhmerScriptSet.EAST_SUBSCRIPT Or uni.type = KhmerScriptSet.SOUTH_SUBSCRIPT Or uni.type = KhmerScriptSet.EAST_VOWEL Or uni.type = KhmerScriptSet.SOUTH_VOWEL Or uni.type = KhmerScriptSet.NORTH_VOWEL Then
+                                        If uNext.type = KhmerScriptSet.EAST_SUBSCRIPT Or uNext.type = KhmerScriptSet.SOUTH_SUBSCRIPT Or uNext.type = KhmerScriptSet.EAST_VOWEL Or uNext.type = KhmerScriptSet.SOUTH_VOWEL Or uNext.type = KhmerScriptSet.NORTH_VOWEL Then
                                             i -= 2
                                             Return New UnicodeWithType(ConsonantSet.NYO, KhmerScriptSet.CONSONANT_MUUSIKATOAN)
                                         Else

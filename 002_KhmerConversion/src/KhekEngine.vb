@@ -337,7 +337,7 @@ Public Class KhekEngine
                                         ' i is three past PO here. i -= 2 leaves it on
                                         ' SRAK_AA, so PO and AA are used and the NIKAHIT is
                                         ' read again by the caller.
-                                        If dummyChar2.type = KhmerScriptSet.EAST_SUBSCRIPT OrElse dummyChar2.type = KhmerScriptSet.SOUTH_SUBSCRIPT OrElse dummyChar2.type = KhmerScriptSet.EAST_VOWEL OrElse dummyChar2.type = KhmerScriptSet.SOUTH_VOWEL OrElse dummyChar2.type = KhmerScriptSet.NORTH_VOWEL Then
+                                        If dummyChar3.type = KhmerScriptSet.EAST_SUBSCRIPT OrElse dummyChar3.type = KhmerScriptSet.SOUTH_SUBSCRIPT OrElse dummyChar3.type = KhmerScriptSet.EAST_VOWEL OrElse dummyChar3.type = KhmerScriptSet.SOUTH_VOWEL OrElse dummyChar3.type = KhmerScriptSet.NORTH_VOWEL Then
                                             i -= 2
                                             Return New UnicodeWithType(ConsonantSet.NYO, KhmerScriptSet.CONSONANT_MUUSIKATOAN)
                                         Else

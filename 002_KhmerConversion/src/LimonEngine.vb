@@ -216,7 +216,7 @@ Public Class LimonEngine
                   If i < str.Length - 1 Then
                     i += 1
                     Dim fourthUni As UnicodeWithType = eng.getUnicode(str(i))
-                    If thirdUni.type = EAST_SUBSCRIPT OrElse thirdUni.type = SOUTH_SUBSCRIPT OrElse thirdUni.type = EAST_VOWEL OrElse thirdUni.type = SOUTH_VOWEL OrElse thirdUni.type = NORTH_VOWEL Then
+                    If fourthUni.type = EAST_SUBSCRIPT OrElse fourthUni.type = SOUTH_SUBSCRIPT OrElse fourthUni.type = EAST_VOWEL OrElse fourthUni.type = SOUTH_VOWEL OrElse fourthUni.type = NORTH_VOWEL Then
                       ' i returns to the SRAK_AA position, so only PO and SRAK_AA are consumed.
                       i -= 2
                       Return New UnicodeWithType(NYO, CONSONANT_MUUSIKATOAN)
@@ -268,7 +268,7 @@ Public Class LimonEngine
   Private Function getKhmerScript(ByVal kCode As UnicodeWithType) As KhmerScript
     Try
       Select Case kCode.type
-        Case CONSONANT
+        Case KhmerScriptSet.CONSONANT
           Return New Consonant(kCode.code)
         Case SPECIAL_SCRIPT
           Return New SpecialScript(kCode.code)

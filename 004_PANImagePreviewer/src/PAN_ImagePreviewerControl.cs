@@ -39,6 +39,8 @@ namespace PAN_ImagePreviewer
             // 2.0 shows 200 image pixels, which becomes the horizontal LargeChange.
             int num3 = (int) (((double) this.ImagePanelControl1.Width) / this.ImagePanelControl1.ZoomFactor);
             int num4 = (int) (((double) this.ImagePanelControl1.Height) / this.ImagePanelControl1.ZoomFactor);
+            // Read before either bar moves: each bar's ValueChanged sets DrawingPosition from both bars.
+            PointF position = this.ImagePanelControl1.DrawingPosition;
             // Maximum is set before Value so that a position near the image edge stays inside the
             // bar range.
             this.hScrollBar1.Maximum = this.ImagePanelControl1.Image.Width;
@@ -56,7 +58,7 @@ namespace PAN_ImagePreviewer
                 this.hScrollBar1.Enabled = true;
                 // The bar value follows DrawingPosition, so the bar range is in image pixels and
                 // not screen pixels.
-                this.hScrollBar1.Value = (int) this.ImagePanelControl1.DrawingPosition.X;
+                this.hScrollBar1.Value = (int) position.X;
             }
             if (num4 >= this.ImagePanelControl1.Image.Height)
             {
@@ -67,7 +69,7 @@ namespace PAN_ImagePreviewer
             {
                 this.vScrollBar1.LargeChange = num4;
                 this.vScrollBar1.Enabled = true;
-                this.vScrollBar1.Value = (int) this.ImagePanelControl1.DrawingPosition.Y;
+                this.vScrollBar1.Value = (int) position.Y;
             }
         }
 

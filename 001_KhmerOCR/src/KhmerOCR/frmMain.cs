@@ -1429,7 +1429,7 @@ namespace KhmerOCR
                 p.Clean();
                 string str = Application.StartupPath + @"\Recognizers\Clean.bmp";
                 p.MakeFile(this.stringToChar(str), "BMP");
-                ImagePreviewer.Image = Image.FromFile(str);
+                ImagePreviewer.Image = Image.FromStream(new MemoryStream(File.ReadAllBytes(str)));
             }
             // Segment returns the number of lines. Each line is then segmented on its own before
             // recognition.
