@@ -39,7 +39,8 @@ namespace PAN_ImagePreviewer
             // 2.0 shows 200 image pixels, which becomes the horizontal LargeChange.
             int num3 = (int) (((double) this.ImagePanelControl1.Width) / this.ImagePanelControl1.ZoomFactor);
             int num4 = (int) (((double) this.ImagePanelControl1.Height) / this.ImagePanelControl1.ZoomFactor);
-            // Read before either bar moves: each bar's ValueChanged sets DrawingPosition from both bars.
+            // Read before either bar moves: each bar's ValueChanged sets DrawingPosition from both
+            // bars.
             PointF position = this.ImagePanelControl1.DrawingPosition;
             // Maximum is set before Value so that a position near the image edge stays inside the
             // bar range.

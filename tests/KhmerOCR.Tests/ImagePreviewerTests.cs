@@ -48,14 +48,14 @@ namespace KhmerOCR.Tests
             }
         }
 
-        // Mono's own export: replaces the command line that Environment.GetCommandLineArgs, and so
-        // Application.StartupPath, reads.
+        // Mono's own export: replaces the command line that Environment.GetCommandLineArgs, and
+        // so Application.StartupPath, reads.
         [DllImport("__Internal")]
         private static extern int mono_runtime_set_main_args(int argc, string[] argv);
 
-        // Under dotnet test Application.StartupPath is the SDK's test host folder; this runs the body
-        // as if the program were started from the test folder, where the build copies what the
-        // program reads beside it (here the panel's Hand1.cur and Hand2.cur).
+        // Under dotnet test Application.StartupPath is the SDK's test host folder; this runs the
+        // body as if the program were started from the test folder, where the build copies what
+        // the program reads beside it (here the panel's Hand1.cur and Hand2.cur).
         public static void FromTestFolder(Action body)
         {
             string[] args = Environment.GetCommandLineArgs();

@@ -22,7 +22,7 @@ public class RecognitionCollection
 [Collection("Recognition")]
 public class RecognitionTests : IDisposable
 {
-    private const string PageText = "Ex\u00ADrkRums\u00A8\u00FAkebRg\nT:jjwmLan";
+    private const string PageText = "Ex\u00B8rkRums\u00AF\u00FAkebRg\nT:JJwmLan";
 
     private static readonly string Folder = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/', '\\');
 
@@ -120,7 +120,7 @@ public class RecognitionTests : IDisposable
                 }
             };
             page.Recognize();
-            Assert.Equal("Ex\u00ADrkRu", page.GetFullText());
+            Assert.Equal("Ex\u00B8rkRu", page.GetFullText());
         }
         Assert.Equal(8, File.ReadAllLines(Path.Combine(Folder, "Recognizers", "Data", "List.scp")).Length);
     }
@@ -131,15 +131,15 @@ public class RecognitionTests : IDisposable
     /// </summary>
     [Theory]
     [InlineData("h002 h001 c001", "8 8 8", "Ek")]                 // Elim: ែ hook + េ give one code
-    [InlineData("c001 v006", "8 2", "k;")]                         // Verif R: ុ too narrow is ់
+    [InlineData("c001 v006", "8 2", "k'")]                         // Verif R: ុ too narrow is ់
     [InlineData("c001 h005", "8 3", "ku")]                         // Verif O: ់ too wide is ុ
     [InlineData("c001 s015", "8 12", "k\u00A1")]                   // Verif *: ្ល -> ្ន -> ្ក
-    [InlineData("c001 s015", "8 16", "k\u00AF")]                   // Verif *: ្ល wide enough stays
-    [InlineData("c034 v002", "8 8", "Di\u00B4")]                   // ិ before the last code of ឌ្ឍ
-    [InlineData("c034 h004", "8 8", "D:\u00B4")]                   // ះ likewise
+    [InlineData("c001 s015", "8 16", "k\u00BB")]                   // Verif *: ្ល wide enough stays
+    [InlineData("c034 v002", "8 8", "Di\u00AD")]                   // ិ before the last code of ឌ្ឍ
+    [InlineData("c034 h004", "8 8", "D:\u00AD")]                   // ះ likewise
     [InlineData("c001 v002", "8 8", "ki")]                         // after a one-code consonant
     [InlineData("h020 c021 c005", "8 8 8", "ebRg")]                // ParentSupport: េ្រ around ប
-    [InlineData("h019 c001", "8 8", "(k")]                        // a free-standing ( opens a line
+    [InlineData("h019 c001", "8 8", "(k")]                         // a free-standing ( opens a line
     public void MappingRulesCorrectTheRecognisedIds(string ids, string widths, string expected)
     {
         string[] id = ids.Split(' ');
