@@ -3,74 +3,14 @@ namespace KhmerOCR.Tests
     using PAN_ImagePreviewer;
     using System;
     using System.Drawing;
-    using System.IO;
     using System.Linq;
     using System.Reflection;
-    using System.Runtime.ExceptionServices;
-    using System.Runtime.InteropServices;
-    using System.Threading;
     using System.Windows.Forms;
     using Xunit;
 
     [CollectionDefinition("ImagePreviewer", DisableParallelization = true)]
     public class ImagePreviewerCollection
     {
-    }
-
-    /// <summary>
-    /// For tests that drive Windows Forms under Mono: a thread of their own, and the program's
-    /// folder moved to the test folder.
-    /// </summary>
-    internal static class FormsTestThread
-    {
-        // Runs the body on its own STA thread and rethrows whatever it throws on the caller's
-        // thread.
-        public static void Run(Action body)
-        {
-            Exception error = null;
-            Thread thread = new Thread(() =>
-            {
-                try
-                {
-                    body();
-                }
-                catch (Exception e)
-                {
-                    error = e;
-                }
-            });
-            thread.SetApartmentState(ApartmentState.STA);
-            thread.Start();
-            thread.Join();
-            if (error != null)
-            {
-                ExceptionDispatchInfo.Capture(error).Throw();
-            }
-        }
-
-        // Mono's own export: replaces the command line that Environment.GetCommandLineArgs, and
-        // so Application.StartupPath, reads.
-        [DllImport("__Internal")]
-        private static extern int mono_runtime_set_main_args(int argc, string[] argv);
-
-        // Under dotnet test Application.StartupPath is the SDK's test host folder; this runs the
-        // body as if the program were started from the test folder, where the build copies what
-        // the program reads beside it (here the panel's Hand1.cur and Hand2.cur).
-        public static void FromTestFolder(Action body)
-        {
-            string[] args = Environment.GetCommandLineArgs();
-            string[] moved = (string[]) args.Clone();
-            moved[0] = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Path.GetFileName(args[0]));
-            mono_runtime_set_main_args(moved.Length, moved);
-            try
-            {
-                body();
-            }
-            finally
-            {
-                mono_runtime_set_main_args(args.Length, args);
-            }
-        }
     }
 
     /// <summary>
@@ -208,32 +148,35 @@ namespace KhmerOCR.Tests
         [Fact]
         public void PressAndDragOrTheBarsPanALargePicture()
         {
-            FormsTestThread.FromTestFolder(() => InForm(previewer =>
+            using (FormsTestThread.FromTestFolder())
             {
-                using (Bitmap image = new Bitmap(1200, 800))
+                InForm(previewer =>
                 {
-                    Control panel = previewer.ImagePanelControl1;
-                    previewer.Image = image;
-                    previewer.ViewOriginalSize();
-                    Paint(previewer);
-                    // Press loads Hand2.cur, hover and release load Hand1.cur from the program's
-                    // folder.
-                    Raise(panel, "OnMouseHover", EventArgs.Empty);
-                    Raise(panel, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0));
-                    Assert.NotEqual(Cursors.Default, panel.Cursor);
-                    Raise(panel, "OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, 60, 70, 0));
-                    Raise(panel, "OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, 50, 50, 0));
-                    Raise(panel, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, 50, 50, 0));
-                    Paint(previewer);
-                    Assert.Equal(new PointF(50f, 50f), previewer.ImagePanelControl1.DrawingPosition);
-                    Assert.Equal(50, HBar(previewer).Value);
-                    Assert.Equal(50, VBar(previewer).Value);
-                    HBar(previewer).Value = 200;
-                    Assert.Equal(200f, previewer.ImagePanelControl1.DrawingPosition.X);
-                    VBar(previewer).Value = 120;
-                    Assert.Equal(new PointF(200f, 120f), previewer.ImagePanelControl1.DrawingPosition);
-                }
-            }));
+                    using (Bitmap image = new Bitmap(1200, 800))
+                    {
+                        Control panel = previewer.ImagePanelControl1;
+                        previewer.Image = image;
+                        previewer.ViewOriginalSize();
+                        Paint(previewer);
+                        // Press loads Hand2.cur, hover and release load Hand1.cur from the program's
+                        // folder.
+                        Raise(panel, "OnMouseHover", EventArgs.Empty);
+                        Raise(panel, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0));
+                        Assert.NotEqual(Cursors.Default, panel.Cursor);
+                        Raise(panel, "OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, 60, 70, 0));
+                        Raise(panel, "OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, 50, 50, 0));
+                        Raise(panel, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, 50, 50, 0));
+                        Paint(previewer);
+                        Assert.Equal(new PointF(50f, 50f), previewer.ImagePanelControl1.DrawingPosition);
+                        Assert.Equal(50, HBar(previewer).Value);
+                        Assert.Equal(50, VBar(previewer).Value);
+                        HBar(previewer).Value = 200;
+                        Assert.Equal(200f, previewer.ImagePanelControl1.DrawingPosition.X);
+                        VBar(previewer).Value = 120;
+                        Assert.Equal(new PointF(200f, 120f), previewer.ImagePanelControl1.DrawingPosition);
+                    }
+                });
+            }
         }
     }
 }

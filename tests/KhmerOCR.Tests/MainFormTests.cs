@@ -9,8 +9,6 @@ namespace KhmerOCR.Tests
     using System.Linq;
     using System.Reflection;
     using System.Runtime.ExceptionServices;
-    using System.Runtime.InteropServices;
-    using System.Threading;
     using System.Windows.Forms;
     using Xunit;
 
@@ -25,39 +23,15 @@ namespace KhmerOCR.Tests
     /// or message box a handler opens is answered by closing it, as Cancel would.
     /// </summary>
     [Collection("MainForm")]
-    public class MainFormTests : IDisposable
+    public class MainFormTests : TempFolderTests
     {
-        private readonly string dir = Path.Combine(Path.GetTempPath(), "MainFormTests" + Guid.NewGuid().ToString("N"));
-
-        public MainFormTests()
-        {
-            Directory.CreateDirectory(this.dir);
-        }
-
-        public void Dispose()
-        {
-            Directory.Delete(this.dir, true);
-        }
-
-        // Mono's own export: replaces the command line that Application.StartupPath reads, which
-        // under dotnet test names the SDK's test host.
-        [DllImport("__Internal")]
-        private static extern int mono_runtime_set_main_args(int argc, string[] argv);
-
-        private static string StartupPath => AppDomain.CurrentDomain.BaseDirectory;
-
         // Runs the body on its own STA thread (Exit's quit message stays there) with a shown
         // frmMain, and rethrows whatever it throws on the test's thread.
         private static void WithMainForm(Action<frmMain> body)
         {
-            Exception error = null;
-            string[] args = Environment.GetCommandLineArgs();
-            string[] moved = (string[]) args.Clone();
-            moved[0] = Path.Combine(StartupPath, Path.GetFileName(args[0]));
-            mono_runtime_set_main_args(moved.Length, moved);
-            Thread thread = new Thread(() =>
+            using (FormsTestThread.FromTestFolder())
             {
-                try
+                FormsTestThread.Run(() =>
                 {
                     using (frmMain form = new frmMain())
                     {
@@ -65,19 +39,7 @@ namespace KhmerOCR.Tests
                         Application.DoEvents();
                         body(form);
                     }
-                }
-                catch (Exception e)
-                {
-                    error = e;
-                }
-            });
-            thread.SetApartmentState(ApartmentState.STA);
-            thread.Start();
-            thread.Join();
-            mono_runtime_set_main_args(args.Length, args);
-            if (error != null)
-            {
-                ExceptionDispatchInfo.Capture(error).Throw();
+                });
             }
         }
 
@@ -154,6 +116,78 @@ namespace KhmerOCR.Tests
             });
         }
 
+        // The scanner stand-in reads the page from the file KHMEROCR_SCAN_IMAGE names and, unset,
+        // cancels. A scan replaces an earlier Scan.bmp and is opened as Open does.
+        [Fact]
+        public void ScanSavesThePageAsScanBmpAndOpensIt()
+        {
+            string scanned = Bitmap("scanned.bmp", PixelFormat.Format1bppIndexed);
+            string scan = Path.Combine(FormsTestThread.Folder, "Recognizers", "Scan.bmp");
+            string variable = Environment.GetEnvironmentVariable("KHMEROCR_SCAN_IMAGE");
+            File.WriteAllText(scan, "earlier");
+            try
+            {
+                WithMainForm(form =>
+                {
+                    ToolStripMenuItem recognize = Field<ToolStripMenuItem>(form, "recognizeToolStripMenuItem");
+                    PAN_ImagePreviewer.PAN_ImagePreviewerControl previewer = Field<PAN_ImagePreviewer.PAN_ImagePreviewerControl>(form, "ImagePreviewer");
+                    Environment.SetEnvironmentVariable("KHMEROCR_SCAN_IMAGE", null);
+                    Assert.Empty(Click(form, "scanToolStripMenuItem_Click"));
+                    Assert.Equal("earlier", File.ReadAllText(scan));
+                    Assert.Null(Field<Page>(form, "p"));
+                    Assert.Null(previewer.Image);
+                    Assert.False(recognize.Enabled);
+
+                    Environment.SetEnvironmentVariable("KHMEROCR_SCAN_IMAGE", scanned);
+                    Assert.Empty(Click(form, "scanToolStripMenuItem_Click"));
+                    Assert.Equal(File.ReadAllBytes(scanned), File.ReadAllBytes(scan));
+                    Assert.NotNull(Field<Page>(form, "p"));
+                    Assert.Equal(new Size(16, 16), previewer.Image.Size);
+                    Assert.True(recognize.Enabled);
+                });
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("KHMEROCR_SCAN_IMAGE", variable);
+                File.Delete(scan);
+            }
+        }
+
+        // Cut, Copy, Paste, Delete, Select All and Clear as the Edit menu calls them. Paste is
+        // enabled once Cut or Copy has filled the clipboard; Clear disables the exports.
+        [Fact]
+        public void EditCommandsChangeTheOutputBox()
+        {
+            WithMainForm(form =>
+            {
+                RichTextBox output = Field<RichTextBox>(form, "rtbOutput");
+                output.Text = "abc def";
+                Assert.False(Field<ToolStripMenuItem>(form, "pasteToolStripMenuItem").Enabled);
+                output.Select(0, 3);
+                Assert.Empty(Click(form, "cutToolStripMenuItem_Click"));
+                Assert.Equal(" def", output.Text);
+                Assert.True(Field<ToolStripMenuItem>(form, "pasteToolStripMenuItem").Enabled);
+                output.Select(4, 0);
+                Assert.Empty(Click(form, "pasteToolStripMenuItem_Click"));
+                Assert.Equal(" defabc", output.Text);
+                output.Select(1, 3);
+                Assert.Empty(Click(form, "copyToolStripMenuItem_Click"));
+                output.Select(0, 0);
+                Assert.Empty(Click(form, "pasteToolStripMenuItem_Click"));
+                Assert.Equal("def defabc", output.Text);
+                output.Select(3, 4);
+                Assert.Empty(Click(form, "deleteToolStripMenuItem_Click"));
+                Assert.Equal("defabc", output.Text);
+                Assert.Empty(Click(form, "selectAllToolStripMenuItem_Click"));
+                Assert.Equal("defabc", output.SelectedText);
+                Assert.True(Field<ToolStripMenuItem>(form, "toMSWord2003docToolStripMenuItem").Enabled);
+                Assert.Empty(Click(form, "clearToolStripMenuItem_Click"));
+                Assert.Equal("", output.Text);
+                Assert.False(Field<ToolStripMenuItem>(form, "toMSWord2003docToolStripMenuItem").Enabled);
+                Assert.False(Field<ToolStripMenuItem>(form, "toTextDocumenttxtToolStripMenuItem").Enabled);
+            });
+        }
+
         [Fact]
         public void TextExportWritesEachLineFeedAsANewLine()
         {
@@ -166,6 +200,26 @@ namespace KhmerOCR.Tests
             });
             string nl = Environment.NewLine;
             Assert.Equal("a" + nl + "b" + nl + nl + "c", File.ReadAllText(path));
+        }
+
+        // The Word stand-in saves RTF: the box's font name and size (in half points), characters
+        // past ASCII as \uN escapes, a line feed as \par.
+        [Fact]
+        public void WordExportWritesTheTextInTheBoxFont()
+        {
+            string path = Path.Combine(this.dir, "out.doc");
+            string font = null;
+            WithMainForm(form =>
+            {
+                RichTextBox output = Field<RichTextBox>(form, "rtbOutput");
+                output.Text = "k\u00B8\n\u1781";
+                font = output.Font.Name + @";}}\f0\fs" + (int) Math.Round(output.Font.Size * 2) + " ";
+                List<string> captions = Click(form, "toMSWord2003docToolStripMenuItem_Click", () => Field<SaveFileDialog>(form, "saveFileDialog1").FileName = path);
+                Assert.Equal(new[] { "Save As", "Khmer OCR" }, captions);
+            });
+            string rtf = File.ReadAllText(path);
+            Assert.Contains(font, rtf);
+            Assert.EndsWith(" k\\u184?\\par\r\n\\u6017?}", rtf);
         }
 
         // The print dialog is cancelled, then the document the handler made is printed to a
@@ -188,10 +242,27 @@ namespace KhmerOCR.Tests
             });
         }
 
+        // View > Text Box (and the context menu's Hide this TextBox) and View > Status Bar hide,
+        // then show again.
+        [Fact]
+        public void ViewHidesAndShowsTheTextBoxAndTheStatusBar()
+        {
+            WithMainForm(form =>
+            {
+                foreach (bool hidden in new[] { true, false })
+                {
+                    Assert.Empty(Click(form, "TextBoxToolStripMenuItem_Click"));
+                    Assert.Empty(Click(form, "StatusBarToolStripMenuItem_Click"));
+                    Assert.Equal(hidden, Field<SplitContainer>(form, "splitContainer1").Panel2Collapsed);
+                    Assert.Equal(!hidden, Field<StatusStrip>(form, "statusStrip1").Visible);
+                }
+            });
+        }
+
         [Fact]
         public void ExitRemovesTheWorkingFiles()
         {
-            string recognizers = Path.Combine(StartupPath, "Recognizers");
+            string recognizers = Path.Combine(FormsTestThread.Folder, "Recognizers");
             string[] folders = { Path.Combine(recognizers, "Data"), Path.Combine(recognizers, "HTK", "Lab") };
             string[] files = { Path.Combine(recognizers, "Clean.bmp"), Path.Combine(recognizers, "Scan.bmp") };
             WithMainForm(form =>
@@ -209,5 +280,6 @@ namespace KhmerOCR.Tests
             });
             Assert.False(folders.Any(Directory.Exists) || files.Any(File.Exists));
         }
+
     }
 }

@@ -3,7 +3,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Runtime.InteropServices;
-using System.Windows.Forms;
+using KhmerOCR.Tests;
 using Xunit;
 
 /// <summary>
@@ -11,46 +11,11 @@ using Xunit;
 /// Segment and Line.Segment. Test pages are drawn in an int grid (1 = ink) and written with
 /// Box.MakeFile.
 /// </summary>
-public class PageTests : IDisposable
+public class PageTests : TempFolderTests
 {
-    private readonly string dir = Path.Combine(Path.GetTempPath(), "PageTests" + Guid.NewGuid().ToString("N"));
-
-    public PageTests()
+    private static Page Open(string path, out int status)
     {
-        Directory.CreateDirectory(this.dir);
-    }
-
-    public void Dispose()
-    {
-        Directory.Delete(this.dir, true);
-    }
-
-    private static void Fill(int[,] grid, int top, int left, int height, int width)
-    {
-        for (int row = top; row < top + height; row++)
-        {
-            for (int col = left; col < left + width; col++)
-            {
-                grid[row, col] = 1;
-            }
-        }
-    }
-
-    private string Write(int[,] grid)
-    {
-        string path = Path.Combine(this.dir, Guid.NewGuid().ToString("N") + ".bmp");
-        Box box = new Box();
-        box.SetData(grid, 1, 0, grid.GetLength(0), 0, grid.GetLength(1));
-        box.MakeFile(path, "BMP");
-        return path;
-    }
-
-    private static unsafe Page Open(string path, out int status)
-    {
-        int read;
-        Page page = new Page(path, 48, 16, new Prerequisite(), new ToolStripStatusLabel(), &read);
-        status = read;
-        return page;
+        return PageFiles.Open(path, 48, 16, new Prerequisite(), out status);
     }
 
     /// <summary>
@@ -84,7 +49,7 @@ public class PageTests : IDisposable
             }
         }
         int status;
-        Page first = Open(this.Write(grid), out status);
+        Page first = Open(PageFiles.Write(grid, this.dir), out status);
         Assert.Equal(1, status);
         string copy = Path.Combine(this.dir, "copy.bmp");
         IntPtr name = Marshal.StringToHGlobalAnsi(copy);
@@ -134,7 +99,7 @@ public class PageTests : IDisposable
         {
             for (int k = 0; k < 3; k++)
             {
-                Fill(grid, top, lefts[k], 14, widths[k]);
+                PageFiles.Fill(grid, top, lefts[k], 14, widths[k]);
             }
             // The middle glyph is a ring: one character despite its hole.
             for (int row = top + 3; row < top + 11; row++)
@@ -146,7 +111,7 @@ public class PageTests : IDisposable
             }
         }
         int status;
-        Page page = Open(this.Write(grid), out status);
+        Page page = Open(PageFiles.Write(grid, this.dir), out status);
         page.Clean();
         Assert.Equal(2, page.Segment());
         for (int line = 0; line < 2; line++)
@@ -167,11 +132,11 @@ public class PageTests : IDisposable
     {
         // A T of one-pixel strokes and a speck beside it, inside the text margins.
         int[,] grid = new int[40, 50];
-        Fill(grid, 10, 10, 1, 11);
-        Fill(grid, 10, 15, 16, 1);
-        Fill(grid, 20, 30, 1, 1);
+        PageFiles.Fill(grid, 10, 10, 1, 11);
+        PageFiles.Fill(grid, 10, 15, 16, 1);
+        PageFiles.Fill(grid, 20, 30, 1, 1);
         int status;
-        Page page = Open(this.Write(grid), out status);
+        Page page = Open(PageFiles.Write(grid, this.dir), out status);
         Assert.True(page.ContainNoise());
         page.Clean();
         Assert.False(page.ContainNoise());

@@ -2,9 +2,9 @@ using System;
 using System.ComponentModel;
 using System.IO;
 using System.Reflection;
-using System.Runtime.InteropServices;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
+using KhmerOCR.Tests;
 using Xunit;
 
 [CollectionDefinition("Recognition", DisableParallelization = true)]
@@ -20,56 +20,31 @@ public class RecognitionCollection
 /// test host, so each test runs with the command line moved to the test folder, alone.
 /// </summary>
 [Collection("Recognition")]
-public class RecognitionTests : IDisposable
+public class RecognitionTests : TempFolderTests
 {
     private const string PageText = "Ex\u00B8rkRums\u00AF\u00FAkebRg\nT:JJwmLan";
 
-    private static readonly string Folder = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/', '\\');
+    private readonly IDisposable fromTestFolder = FormsTestThread.FromTestFolder();
 
-    private readonly string[] args = Environment.GetCommandLineArgs();
-
-    // Mono's own export: replaces the command line that Application.StartupPath reads.
-    [DllImport("__Internal")]
-    private static extern int mono_runtime_set_main_args(int argc, string[] argv);
-
-    public RecognitionTests()
+    public override void Dispose()
     {
-        string[] moved = (string[])this.args.Clone();
-        moved[0] = Path.Combine(Folder, Path.GetFileName(this.args[0]));
-        mono_runtime_set_main_args(moved.Length, moved);
-    }
-
-    public void Dispose()
-    {
-        mono_runtime_set_main_args(this.args.Length, this.args);
-    }
-
-    private unsafe class TestPage : Page
-    {
-        public TestPage(string file, int frameSizeX, int frameSizeY, Prerequisite pre, int* status)
-            : base(file, frameSizeX, frameSizeY, pre, new ToolStripStatusLabel(), status)
-        {
-        }
-
-        public void Map()
-        {
-            Mapping();
-        }
+        this.fromTestFolder.Dispose();
+        base.Dispose();
     }
 
     /// <summary>
     /// Runs frmMain.Initialize on a form whose constructor never ran, opens the page and segments
     /// it as frmMain's DoWork does.
     /// </summary>
-    private static unsafe TestPage Open(string file, BackgroundWorker worker)
+    private static Page Open(string file, BackgroundWorker worker)
     {
         Type type = typeof(Page).Assembly.GetType("KhmerOCR.frmMain");
         object form = FormatterServices.GetUninitializedObject(type);
         BindingFlags flags = BindingFlags.NonPublic | BindingFlags.Instance;
         type.GetMethod("Initialize", flags).Invoke(form, null);
         int status;
-        TestPage page = new TestPage(file, (int)type.GetField("FrameSizeX", flags).GetValue(form),
-            (int)type.GetField("FrameSizeY", flags).GetValue(form), (Prerequisite)type.GetField("prerequisite", flags).GetValue(form), &status);
+        Page page = PageFiles.Open(file, (int)type.GetField("FrameSizeX", flags).GetValue(form),
+            (int)type.GetField("FrameSizeY", flags).GetValue(form), (Prerequisite)type.GetField("prerequisite", flags).GetValue(form), out status);
         Assert.Equal(1, status);
         page.Clean();
         int lines = page.Segment();
@@ -91,15 +66,15 @@ public class RecognitionTests : IDisposable
     [Fact]
     public void RecognizesThePageIntoLimonText()
     {
-        Assert.Equal(Folder, Application.StartupPath);
-        using (TestPage page = Open(Path.Combine(Folder, "RecognitionPage.bmp"), Worker()))
+        Assert.Equal(FormsTestThread.Folder, Application.StartupPath);
+        using (Page page = Open(Path.Combine(FormsTestThread.Folder, "RecognitionPage.bmp"), Worker()))
         {
             page.Recognize();
             Assert.Equal(PageText, page.GetFullText());
         }
-        string[] list = File.ReadAllLines(Path.Combine(Folder, "Recognizers", "Data", "List.scp"));
+        string[] list = File.ReadAllLines(Path.Combine(FormsTestThread.Folder, "Recognizers", "Data", "List.scp"));
         Assert.Equal(29, list.Length);
-        byte[] file = File.ReadAllBytes(Path.Combine(Folder, "Recognizers", "Data", "00000.fea"));
+        byte[] file = File.ReadAllBytes(Path.Combine(FormsTestThread.Folder, "Recognizers", "Data", "00000.fea"));
         // One 18-value frame: nSamples 1, sampPeriod 100000, sampSize 72, parmKind USER.
         Assert.Equal(new byte[] { 0, 0, 0, 1, 0, 1, 0x86, 0xA0, 0, 72, 0, 9 }, SubArray(file, 0, 12));
         Assert.Equal(12 + 72, file.Length);
@@ -109,7 +84,7 @@ public class RecognitionTests : IDisposable
     public void StopSignalEndsTheRunWithTheTextMappedSoFar()
     {
         BackgroundWorker worker = Worker();
-        using (TestPage page = Open(Path.Combine(Folder, "RecognitionPage.bmp"), worker))
+        using (Page page = Open(Path.Combine(FormsTestThread.Folder, "RecognitionPage.bmp"), worker))
         {
             // 8 of the 29 characters give 27 %: the stop comes after the CRO of ក្រុម and its ុ.
             worker.ProgressChanged += (sender, e) =>
@@ -122,7 +97,7 @@ public class RecognitionTests : IDisposable
             page.Recognize();
             Assert.Equal("Ex\u00B8rkRu", page.GetFullText());
         }
-        Assert.Equal(8, File.ReadAllLines(Path.Combine(Folder, "Recognizers", "Data", "List.scp")).Length);
+        Assert.Equal(8, File.ReadAllLines(Path.Combine(FormsTestThread.Folder, "Recognizers", "Data", "List.scp")).Length);
     }
 
     /// <summary>
@@ -148,20 +123,11 @@ public class RecognitionTests : IDisposable
         int left = 10;
         for (int k = 0; k < id.Length; k++)
         {
-            for (int row = 10; row < 30; row++)
-            {
-                for (int col = left; col < left + int.Parse(width[k]); col++)
-                {
-                    grid[row, col] = 1;
-                }
-            }
+            PageFiles.Fill(grid, 10, left, 20, int.Parse(width[k]));
             left += 30;
         }
-        string file = Path.Combine(Path.GetTempPath(), "RecognitionTests" + Guid.NewGuid().ToString("N") + ".bmp");
-        Box box = new Box();
-        box.SetData(grid, 1, 0, grid.GetLength(0), 0, grid.GetLength(1));
-        box.MakeFile(file, "BMP");
-        string lab = Path.Combine(Folder, "Recognizers", "HTK", "Lab");
+        string file = PageFiles.Write(grid, this.dir);
+        string lab = Path.Combine(FormsTestThread.Folder, "Recognizers", "HTK", "Lab");
         Directory.CreateDirectory(lab);
         string mlf = "#!MLF!#\n";
         for (int k = 0; k < id.Length; k++)
@@ -169,18 +135,11 @@ public class RecognitionTests : IDisposable
             mlf += "\"*/" + k + ".rec\"\n" + (k % 2 == 0 ? "0 200000 " + id[k] + " -12.5" : id[k]) + "\n.\n";
         }
         File.WriteAllText(Path.Combine(lab, "Result.mlf"), mlf);
-        try
+        using (Page page = Open(file, Worker()))
         {
-            using (TestPage page = Open(file, Worker()))
-            {
-                Assert.Equal(id.Length, page.getLineData(0).GetNumberOfCharacter());
-                page.Map();
-                Assert.Equal(expected, page.GetFullText());
-            }
-        }
-        finally
-        {
-            File.Delete(file);
+            Assert.Equal(id.Length, page.getLineData(0).GetNumberOfCharacter());
+            typeof(Page).GetMethod("Mapping", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(page, null);
+            Assert.Equal(expected, page.GetFullText());
         }
     }
 
