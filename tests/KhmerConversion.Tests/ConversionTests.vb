@@ -51,6 +51,9 @@ Public Class ConversionTests
         ' ExtractData writes beside the library here: the test domain has no entry assembly.
         Dim path As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(GetType(ExtractData).Assembly.Location), "terminatorGraph.dat")
         Dim original As String = File.ReadAllText(path)
+        ' checkHeader leaves its reader to the finalizer; until it runs, the file cannot be written.
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
         Try
             File.WriteAllText(path, original & "# kept" & vbLf)
             Dim extract As New ExtractData()
