@@ -1371,13 +1371,17 @@ public partial class Page : IDisposable {
 
 	/// <summary>
 	/// Splits the page into horizontal bands of inked rows, each becoming a Line across the full
-	/// width. Needs statusLabel, which only the constructor taking a label sets. Bands are appended
-	/// to lineData, so a second call adds to the bands of the first.
+	/// width. Needs statusLabel, which only the constructor taking a label sets. Each call cuts the
+	/// page afresh: the lines of an earlier call are disposed.
 	/// </summary>
 	public unsafe int Segment()
 	{
 		// Lines
 		statusLabel.Text = "Segmenting, please wait...";
+		for (int i = 0; i < lineData.Length; i++) {
+			lineData[i].Dispose();
+		}
+		lineData = new Line[0];
 
 		// Declaration section
 		int line_start = 0;

@@ -47,13 +47,19 @@ public class RecognitionTests : TempFolderTests
             (int)type.GetField("FrameSizeY", flags).GetValue(form), (Prerequisite)type.GetField("prerequisite", flags).GetValue(form), out status);
         Assert.Equal(1, status);
         page.Clean();
+        Segment(page);
+        page.SetProgressHandler(worker);
+        return page;
+    }
+
+    // The page's lines, then each line's characters, as DoWork cuts them before each run.
+    private static void Segment(Page page)
+    {
         int lines = page.Segment();
         for (int i = 0; i < lines; i++)
         {
             page.getLineData(i).Segment();
         }
-        page.SetProgressHandler(worker);
-        return page;
     }
 
     private static BackgroundWorker Worker()
@@ -78,6 +84,19 @@ public class RecognitionTests : TempFolderTests
         // One 18-value frame: nSamples 1, sampPeriod 100000, sampSize 72, parmKind USER.
         Assert.Equal(new byte[] { 0, 0, 0, 1, 0, 1, 0x86, 0xA0, 0, 72, 0, 9 }, SubArray(file, 0, 12));
         Assert.Equal(12 + 72, file.Length);
+    }
+
+    // A second Recognize click on the same page cuts it afresh and gives the same text.
+    [Fact]
+    public void SecondRunOnTheSamePageGivesTheSameText()
+    {
+        using (Page page = Open(Path.Combine(FormsTestThread.Folder, "RecognitionPage.bmp"), Worker()))
+        {
+            page.Recognize();
+            Segment(page);
+            page.Recognize();
+            Assert.Equal(PageText, page.GetFullText());
+        }
     }
 
     [Fact]
