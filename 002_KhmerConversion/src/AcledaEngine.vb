@@ -41,7 +41,7 @@ Public Class AcledaEngine
 
                     If uni.code = SpecialScriptSet.NYO_ANG Then
                         'In ACLEADA's font , this character is dependent Vowel, but in Khmer Unicode, it's a ConsonantMuusikatoan
-                        Dim preUni As UnicodeWithType = eng.getUnicode(str.Chars(i - 1)) 'in case , you need to check previous character for a correct conversion
+                        Dim preUni As UnicodeWithType = eng.getUnicode(If(i > 0, str.Chars(i - 1), " "c)) 'in case , you need to check previous character for a correct conversion
 
                         ' After BA, the NYO_ANG goes through catchIllegalNYO and becomes NYO.
                         ' Otherwise this single input character expands to two elements, PO
@@ -83,10 +83,10 @@ Public Class AcledaEngine
     End Function
 
     ''' <summary>
-    ''' i is passed ByVal here, so characters absorbed by catchSpecialCases are not skipped by the
-    ''' loop in toCSS. Only the current character counts as consumed.
+    ''' i is passed ByRef here, so characters absorbed by catchSpecialCases are skipped by the
+    ''' loop in toCSS.
     ''' </summary>
-    Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByVal i As Long)
+    Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByRef i As Long)
         Try
             Dim kScript As KhmerScript
 

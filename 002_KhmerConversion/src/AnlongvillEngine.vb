@@ -37,7 +37,7 @@ Public Class AnlongvillEngine
 
                     If uni.code = SpecialScriptSet.NYO_ANG Then
                         'In ACLEADA's font , this character is dependent Vowel, but in Khmer Unicode, it's a ConsonantMuusikatoan
-                        Dim preUni As UnicodeWithType = eng.getUnicode(str.Chars(i - 1)) 'in case , you need to check previous character for a correct conversion
+                        Dim preUni As UnicodeWithType = eng.getUnicode(If(i > 0, str.Chars(i - 1), " "c)) 'in case , you need to check previous character for a correct conversion
 
                         ' After BA, this becomes NYO through catchIllegalNYO. Otherwise the one
                         ' character is written as two elements, PO then srak_a.
@@ -78,10 +78,9 @@ Public Class AnlongvillEngine
     End Function
 
     ''' <summary>
-    ''' i is a ByVal copy here, so characters merged by catchSpecialCases are not skipped by toCSS.
-    ''' Only the current character is consumed.
+    ''' i is passed ByRef here, so characters merged by catchSpecialCases are skipped by toCSS.
     ''' </summary>
-    Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByVal i As Long)
+    Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByRef i As Long)
         Try
             Dim kScript As KhmerScript
 

@@ -440,8 +440,9 @@ Public Class ConversionController
 
         i = 0
         j = 0
+        Dim objReader As StreamReader = Nothing
         Try
-            Dim objReader As StreamReader = File.OpenText(filename)
+            objReader = File.OpenText(filename)
             row = ""
             Do
                 If checkHeader(filename) Then
@@ -467,11 +468,12 @@ Public Class ConversionController
                     Throw New Exception("NOT PLC FILE : The file < " & filename & "> might have been changed. Please check again!!!")
                 End If
             Loop Until row Is Nothing
-            objReader.Close()
         Catch ex As ArgumentException
             Throw New Exception(ex.Message)
         Catch ex As Exception
             Throw New Exception(ex.Message)
+        Finally
+            If objReader IsNot Nothing Then objReader.Close()
         End Try
     End Sub
 
@@ -489,6 +491,7 @@ Public Class ConversionController
                     Exit Do
                 End If
             Loop Until row Is Nothing
+            objReader.Close()
             If row <> vbNullString AndAlso row <> "" AndAlso row.Trim() = "# Author : PAN Localization Cambodia" Then
                 Return True
             Else

@@ -15,7 +15,7 @@ Public Class Engine
     Public Sub New(ByVal fileName As String)
         Dim line As String = ""
         Dim unicode As Integer = 0, ascii As Integer = 0, [type] As Byte = 0
-        Dim objReader As StreamReader
+        Dim objReader As StreamReader = Nothing
         Try
             Me.dico = New FontDictionary
             'Check PLC file
@@ -43,9 +43,10 @@ Public Class Engine
             Else
                 Throw New System.Exception("NOT PLC FILE : The file < " + fileName + "> might have been changed. Please check again!!!")
             End If
-            objReader.Close()
         Catch ex As Exception
             Throw New Exception(ex.Message)
+        Finally
+            If objReader IsNot Nothing Then objReader.Close()
         End Try
     End Sub
 
@@ -87,6 +88,7 @@ Public Class Engine
                     End If
                 End If
             Loop Until txt Is Nothing
+            objReader.Close()
             If txt <> Nothing AndAlso txt <> "" Then
                 If txt.Trim() = "# Author : TordeTec Cambodia" Then
                     Return True

@@ -95,7 +95,7 @@ Public Class FKEngine
     End Sub
 
     'Handle: Independent Script in Convert FK font to Unicode font such as Limon, ABCZS, WinDevKum etc. 
-    Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByVal i As Long)
+    Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByRef i As Long)
         Dim aCon As KhmerScript
         Try
             Dim script As UnicodeWithType

@@ -52,7 +52,7 @@ Public Class FontDictionary
     ''' <summary>
     ''' Rejects codes below &amp;H20, the space character, so control codes cannot become keys.
     ''' </summary>
-    Protected Sub OnInsert(ByVal key As Integer, ByVal value As UnicodeWithType)
+    Protected Overrides Sub OnInsert(ByVal key As Object, ByVal value As Object)
         If key.GetType() IsNot System.Type.GetType("System.Int32") Then
             Throw New ArgumentException("Key must be of type integer.", "key")
         Else
@@ -65,8 +65,8 @@ Public Class FontDictionary
             Throw New ArgumentException("Value must be of type UnicodeWithType.", "Value")
         End If
     End Sub
-    Protected Sub OnRemove(ByVal key As Integer, ByVal value As UnicodeWithType)
-        If key.GetType() IsNot System.Type.GetType("System.int32") Then
+    Protected Overrides Sub OnRemove(ByVal key As Object, ByVal value As Object)
+        If key.GetType() IsNot System.Type.GetType("System.Int32") Then
             Throw New ArgumentException("Key must be of type integer.", "key")
         Else
             Select Case key
@@ -78,7 +78,7 @@ Public Class FontDictionary
     ''' <summary>
     ''' The same &amp;H20 lower bound applies when an entry is replaced.
     ''' </summary>
-    Protected Sub OnSet(ByVal key As Integer, ByVal oldValue As Object, ByVal newValue As UnicodeWithType)
+    Protected Overrides Sub OnSet(ByVal key As Object, ByVal oldValue As Object, ByVal newValue As Object)
         If key.GetType() IsNot System.Type.GetType("System.Int32") Then
             Throw New ArgumentException("Key must be of type integer.", "key")
         Else
@@ -96,7 +96,7 @@ Public Class FontDictionary
     ''' <summary>
     ''' The same &amp;H20 lower bound applies here, and the value must be a UnicodeWithType.
     ''' </summary>
-    Protected Sub OnValidate(ByVal key As Integer, ByVal value As UnicodeWithType)
+    Protected Overrides Sub OnValidate(ByVal key As Object, ByVal value As Object)
         If key.GetType() IsNot System.Type.GetType("System.Int32") Then
             Throw New ArgumentException("key must be of type integer.", "key")
         Else

@@ -118,10 +118,9 @@ Public Class KhekEngine
     End Sub
 
     ''' <summary>
-    ''' i is ByVal here, so look-ahead done by catchSpecialCases does not move the position held
-    ''' in toCSS.
+    ''' i is ByRef here, so look-ahead done by catchSpecialCases moves the position held in toCSS.
     ''' </summary>
-    Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByVal i As Long)
+    Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByRef i As Long)
         Try
             Dim script As KhmerScript
             Dim catchUni As UnicodeWithType

@@ -57,9 +57,9 @@ Public Class LimonEngine
   End Function
 
   ''' <summary>
-  ''' i is ByVal here, so any lookahead inside this method does not move the main loop's index.
+  ''' i is ByRef here, so characters merged by catchSpecialCases are skipped by the main loop.
   ''' </summary>
-  Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByVal i As Long)
+  Private Sub catchIndependentScriptCase(ByVal khmerUni As UnicodeWithType, ByRef khmerArray As Collection, ByVal str As String, ByRef i As Long)
     Try
       If khmerUni.code = YUUKALEAPINTU Then
         If i - 1 >= 0 Then
