@@ -235,6 +235,7 @@ public class Box : IDisposable
             Module1.delete(this.Data[row]);
         }
         Module1.delete(this.Data);
+        this.Data = null;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
@@ -317,9 +318,9 @@ public class Box : IDisposable
     /// <summary>
     /// Data is freed only on the disposing path, when b is true.
     /// </summary>
-    protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool b)
+    protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool b)
     {
-        if (b)
+        if (b && this.Data != null)
         {
             this.FreeData();
         }

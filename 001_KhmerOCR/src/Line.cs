@@ -122,12 +122,15 @@ public class Line : IDisposable
         {
             data.Dispose();
         }
-        for (int i = 0; i < this.characterData.Length; i++)
+        if (this.characterData != null)
         {
-            IDisposable character = this.characterData[i];
-            if (character != null)
+            for (int i = 0; i < this.characterData.Length; i++)
             {
-                character.Dispose();
+                IDisposable character = this.characterData[i];
+                if (character != null)
+                {
+                    character.Dispose();
+                }
             }
         }
         this.characterData = null;
@@ -199,10 +202,11 @@ public class Line : IDisposable
                     else
                     {
                         int[] neighbourLabels = new int[4];
-                        neighbourLabels[0] = this.Labels[row, col - 1];
-                        neighbourLabels[1] = this.Labels[row - 1, col - 1];
-                        neighbourLabels[2] = this.Labels[row - 1, col];
-                        neighbourLabels[3] = this.Labels[row - 1, col + 1];
+                        // A neighbour off the box has no ink and so no label.
+                        neighbourLabels[0] = neighbours[0] ? this.Labels[row, col - 1] : 0;
+                        neighbourLabels[1] = neighbours[1] ? this.Labels[row - 1, col - 1] : 0;
+                        neighbourLabels[2] = neighbours[2] ? this.Labels[row - 1, col] : 0;
+                        neighbourLabels[3] = neighbours[3] ? this.Labels[row - 1, col + 1] : 0;
                         // The pixel provisionally takes the smallest nonzero neighbour label. Each
                         // labelled neighbour is then merged with it, so the second pass can make
                         // equivalent labels agree.
@@ -504,12 +508,16 @@ public class Line : IDisposable
     }
     /// <summary>
     /// Counts cells of region_number in one row across columns y1..y2 inclusive; here y1 and y2 are
-    /// column bounds. All indices must lie inside Labels.
+    /// column bounds. Cells outside Labels count as none.
     /// </summary>
     public int RowIntensity(int y1, int y2, int row, int region_number)
     {
         int count = 0;
-        for (int col = y1; col <= y2; col++)
+        if (row < 0 || row >= this.Labels.GetLength(0))
+        {
+            return count;
+        }
+        for (int col = Math.Max(y1, 0); col <= Math.Min(y2, this.Labels.GetLength(1) - 1); col++)
         {
             if (this.Labels[row, col] == region_number)
             {
@@ -519,12 +527,17 @@ public class Line : IDisposable
         return count;
     }
     /// <summary>
-    /// Counts cells of region_number in one column across rows x1..x2 inclusive.
+    /// Counts cells of region_number in one column across rows x1..x2 inclusive. Cells outside
+    /// Labels count as none.
     /// </summary>
     public int ColIntensity(int x1, int x2, int col, int region_number)
     {
         int count = 0;
-        for (int row = x1; row <= x2; row++)
+        if (col < 0 || col >= this.Labels.GetLength(1))
+        {
+            return count;
+        }
+        for (int row = Math.Max(x1, 0); row <= Math.Min(x2, this.Labels.GetLength(0) - 1); row++)
         {
             if (this.Labels[row, col] == region_number)
             {

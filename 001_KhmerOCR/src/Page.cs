@@ -443,6 +443,7 @@ public partial class Page : IDisposable {
 		while (ParNonAligneEnum.MoveNext())
 		{
 			key = (string) ParNonAligneEnum.Key;
+			bPostProcess = false;
 
 			// A leading '*' makes a replacement restart the enumeration, so the new ID can be
 			// replaced again by another entry. Without it the first match ends the search.
@@ -1179,7 +1180,9 @@ public partial class Page : IDisposable {
 		}
 		else {
 
-			// Intensity profiles are cleared out first
+			// Intensity profiles of an earlier call are freed first
+			Marshal.FreeHGlobal((IntPtr) WidthIntensity);
+			Marshal.FreeHGlobal((IntPtr) HeightIntensity);
 			WidthIntensity = (int*) 0;
 			HeightIntensity = (int*) 0;
 
@@ -1393,6 +1396,7 @@ public partial class Page : IDisposable {
 
 		// Vertical profiling
 		if (HeightIntensity != null) {
+			Marshal.FreeHGlobal((IntPtr) HeightIntensity);
 			HeightIntensity = null;
 		}
 		CalculateHeightIntensity();

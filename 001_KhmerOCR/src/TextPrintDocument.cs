@@ -54,9 +54,9 @@ public class TextPrintDocument : PrintDocument
         float x = (float)(e.MarginBounds.Left);
         float y = (float)(e.MarginBounds.Top);
         float fontHeight = printFont.GetHeight(g);
-        // Fractional lines count as a full slot: a 100-unit margin height with 15-unit lines gives
-        // 6.67, so seven lines are drawn and the last may cross the bottom margin.
-        float lineCountPerPage = (float)(e.MarginBounds.Height / fontHeight);
+        // Only whole lines fit: a 100-unit margin height with 15-unit lines gives 6.67, so six
+        // lines are drawn.
+        float lineCountPerPage = (float)Math.Floor(e.MarginBounds.Height / fontHeight);
         int i = 0;
 
         while (((float)i) < lineCountPerPage &&
@@ -81,6 +81,7 @@ public class TextPrintDocument : PrintDocument
 
     protected override void OnBeginPrint(PrintEventArgs e)
     {
+        base.OnBeginPrint(e);
         // Re-splitting and resetting the index lets the same document print again from the first
         // line.
         this.lines = this.textToPrint.Split('\n');

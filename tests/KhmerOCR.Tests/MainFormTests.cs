@@ -223,7 +223,7 @@ namespace KhmerOCR.Tests
         }
 
         // The print dialog is cancelled, then the document the handler made is printed to a
-        // preview: each page holds as many lines as start within the margin height.
+        // preview: each page holds as many lines as fit within the margin height.
         [Fact]
         public void PrintSpreadsTheLinesOverPagesByTheMarginHeight()
         {
@@ -233,7 +233,7 @@ namespace KhmerOCR.Tests
                 Assert.Equal(new[] { "Print" }, Click(form, "printToolStripMenuItem_Click"));
                 TextPrintDocument document = Field<TextPrintDocument>(form, "printDoc");
                 int perPage = 0;
-                document.PrintPage += (sender, e) => perPage = (int) Math.Ceiling(e.MarginBounds.Height / document.PrintFont.GetHeight(e.Graphics));
+                document.PrintPage += (sender, e) => perPage = (int) Math.Floor(e.MarginBounds.Height / document.PrintFont.GetHeight(e.Graphics));
                 PreviewPrintController preview = new PreviewPrintController();
                 document.PrintController = preview;
                 document.Print();

@@ -127,6 +127,38 @@ public class PageTests : TempFolderTests
         }
     }
 
+    // Glyphs touching the page's left and right edges, cut without Clean, keep their full width.
+    [Fact]
+    public void GlyphsOnThePageEdgesAreCut()
+    {
+        int[,] grid = new int[40, 50];
+        PageFiles.Fill(grid, 10, 0, 14, 6);
+        PageFiles.Fill(grid, 10, 44, 14, 6);
+        int status;
+        Page page = Open(PageFiles.Write(grid, this.dir), out status);
+        Assert.Equal(1, page.Segment());
+        Line line = page.getLineData(0);
+        Assert.Equal(2, line.Segment());
+        Assert.Equal(0, line.GetCharacterData(0).GetY1());
+        Assert.Equal(44, line.GetCharacterData(1).GetY1());
+        Assert.Equal(6, line.GetCharacterData(1).GetWidth());
+    }
+
+    // A page disposed after its lines, but not their characters, were cut; a line disposed twice.
+    [Fact]
+    public void APageCutIntoLinesOnlyIsReleased()
+    {
+        int[,] grid = new int[40, 50];
+        PageFiles.Fill(grid, 10, 10, 14, 8);
+        int status;
+        Page page = Open(PageFiles.Write(grid, this.dir), out status);
+        page.Clean();
+        Assert.Equal(1, page.Segment());
+        Line line = page.getLineData(0);
+        page.Dispose();
+        line.Dispose();
+    }
+
     [Fact]
     public void CleanRemovesASpeckAndKeepsAGlyph()
     {

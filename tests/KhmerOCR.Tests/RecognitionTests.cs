@@ -162,6 +162,26 @@ public class RecognitionTests : TempFolderTests
         }
     }
 
+    // An unstarred Verif entry ends the search, though a starred entry came before it.
+    [Fact]
+    public void VerifEndsAtAnUnstarredReplacement()
+    {
+        int[,] grid = new int[40, 40];
+        PageFiles.Fill(grid, 10, 10, 20, 8);
+        Prerequisite pre = new Prerequisite();
+        pre.Verif = new System.Collections.Hashtable();
+        pre.Verif.Add("*s015", "15|s010|R");
+        pre.Verif.Add("c001", "99|c002|R");
+        pre.Verif.Add("c002", "99|c003|R");
+        int status;
+        using (Page page = PageFiles.Open(PageFiles.Write(grid, this.dir), 36, 8, pre, out status))
+        {
+            object[] args = { "c001", 8 };
+            typeof(Page).GetMethod("Validate", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(page, args);
+            Assert.Equal("c002", args[0]);
+        }
+    }
+
     private static byte[] SubArray(byte[] data, int start, int length)
     {
         byte[] part = new byte[length];

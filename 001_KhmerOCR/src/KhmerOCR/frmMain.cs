@@ -1416,7 +1416,8 @@ namespace KhmerOCR
 
         /// <summary>
         /// Runs on the worker thread. The worker is handed to the page so that it can report
-        /// progress, which arrives in backgroundWorker1_ProgressChanged.
+        /// progress, which arrives in backgroundWorker1_ProgressChanged. The preview, the captions
+        /// and the cursor are changed through Invoke, on the window's own thread.
         /// </summary>
         private unsafe void backgroundWorker1_DoWork(object sender, DoWorkEventArgs e)
         {
@@ -1429,7 +1430,7 @@ namespace KhmerOCR
                 p.Clean();
                 string str = Application.StartupPath + @"\Recognizers\Clean.bmp";
                 p.MakeFile(this.stringToChar(str), "BMP");
-                ImagePreviewer.Image = Image.FromStream(new MemoryStream(File.ReadAllBytes(str)));
+                Invoke((MethodInvoker) delegate { ImagePreviewer.Image = Image.FromStream(new MemoryStream(File.ReadAllBytes(str))); });
             }
             // Segment returns the number of lines. Each line is then segmented on its own before
             // recognition.
@@ -1441,11 +1442,14 @@ namespace KhmerOCR
             }
             // The Stop captions are set only after segmentation, so stopping is offered just
             // during Recognize.
-            recognizeToolStripMenuItem.Text = "Stop";
-            toolStripButtonRecognize.Text = "Stop";
-            recognizeToolStripMenuItem.Enabled = true;
-            toolStripButtonRecognize.Enabled = true;
-            Cursor = Cursors.Default;
+            Invoke((MethodInvoker) delegate
+            {
+                recognizeToolStripMenuItem.Text = "Stop";
+                toolStripButtonRecognize.Text = "Stop";
+                recognizeToolStripMenuItem.Enabled = true;
+                toolStripButtonRecognize.Enabled = true;
+                Cursor = Cursors.Default;
+            });
             p.Recognize();
         }
 
