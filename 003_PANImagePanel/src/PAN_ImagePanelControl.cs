@@ -393,6 +393,8 @@ namespace PAN_ImagePanel
                 this.image;
             set
             {
+                // The control's copy of the previous picture is released once the new one is set.
+                Bitmap previous = this.image;
                 if (value == null)
                 {
                     this.image = null;
@@ -410,12 +412,17 @@ namespace PAN_ImagePanel
                     Bitmap bitmap = new Bitmap(value);
                     this.image = bitmap;
                     this.image = bitmap.Clone(bounds, PixelFormat.Format32bppPArgb);
+                    bitmap.Dispose();
                     this.zoomFactor = Math.Min((double) (((double) this.ClientSize.Width) / ((double) this.image.Width)), (double) (((double) this.ClientSize.Height) / ((double) this.image.Height)));
                     this.ActualDisplaySize.Width = (int) (this.image.Width * this.zoomFactor);
                     this.ActualDisplaySize.Height = (int) (this.image.Height * this.zoomFactor);
                     this.des = new RectangleF((float) ((this.ClientSize.Width - this.ActualDisplaySize.Width) / 2), (float) ((this.ClientSize.Height - this.ActualDisplaySize.Height) / 2), (float) this.ClientSize.Width, (float) this.ClientSize.Height);
                     // FitToWindow sets the factor again through the clamping setter and redraws.
                     this.FitToWindow();
+                }
+                if (previous != null)
+                {
+                    previous.Dispose();
                 }
             }
         }

@@ -81,7 +81,7 @@ namespace PAN_ImagePreviewer
             {
                 // While the scroll bars are shown, the panel gives up the bar thickness on each
                 // side so that it does not lie under them.
-                Size size2 = new Size(base.Width - this.hScrollBar1.Height, base.Height - this.vScrollBar1.Width);
+                Size size2 = new Size(base.Width - this.vScrollBar1.Width, base.Height - this.hScrollBar1.Height);
                 size = size2;
             }
             this.ImagePanelControl1.Size = size;

@@ -76,8 +76,11 @@ namespace KhmerOCR.Tests
                     Assert.Equal(0.5, previewer.ImagePanelControl1.ZoomFactor, 6);
                     Assert.False(HBar(previewer).Enabled);
                     Assert.False(VBar(previewer).Enabled);
+                    Image shown = previewer.Image;
                     previewer.Image = tall;
                     Assert.Equal(0.25, previewer.ImagePanelControl1.ZoomFactor, 6);
+                    // The panel's copy of the wide picture is released.
+                    Assert.Throws<ArgumentException>(() => shown.Width);
                     previewer.ViewOriginalSize();
                     Assert.Equal(1.0, previewer.ImagePanelControl1.ZoomFactor);
                     previewer.FitToWindow();
