@@ -55,8 +55,8 @@ public class TextPrintDocument : PrintDocument
         float y = (float)(e.MarginBounds.Top);
         float fontHeight = printFont.GetHeight(g);
         // Only whole lines fit: a 100-unit margin height with 15-unit lines gives 6.67, so six
-        // lines are drawn.
-        float lineCountPerPage = (float)Math.Floor(e.MarginBounds.Height / fontHeight);
+        // lines are drawn. A line taller than the margin height still gets a page of its own.
+        float lineCountPerPage = (float)Math.Max(1.0, Math.Floor(e.MarginBounds.Height / fontHeight));
         int i = 0;
 
         while (((float)i) < lineCountPerPage &&
