@@ -100,18 +100,18 @@ namespace KhmerOCR.Tests
             {
                 ToolStripMenuItem recognize = Field<ToolStripMenuItem>(form, "recognizeToolStripMenuItem");
                 Assert.Equal(new[] { "Khmer OCR" }, Click(form, "OpenPage", null, colour));
-                Assert.Null(Field<Page>(form, "p"));
+                Assert.Null(Field<Page>(form, "page"));
                 Assert.False(recognize.Enabled);
 
                 Assert.Empty(Click(form, "OpenPage", null, monochrome));
-                Page page = Field<Page>(form, "p");
+                Page page = Field<Page>(form, "page");
                 Image preview = Field<PAN_ImagePreviewer.PAN_ImagePreviewerControl>(form, "ImagePreviewer").Image;
                 Assert.NotNull(page);
                 Assert.Equal(new Size(16, 16), preview.Size);
                 Assert.True(recognize.Enabled);
 
                 Assert.Equal(new[] { "Khmer OCR" }, Click(form, "OpenPage", null, colour));
-                Assert.Same(page, Field<Page>(form, "p"));
+                Assert.Same(page, Field<Page>(form, "page"));
                 Assert.Same(preview, Field<PAN_ImagePreviewer.PAN_ImagePreviewerControl>(form, "ImagePreviewer").Image);
             });
         }
@@ -134,14 +134,14 @@ namespace KhmerOCR.Tests
                     Environment.SetEnvironmentVariable("KHMEROCR_SCAN_IMAGE", null);
                     Assert.Empty(Click(form, "scanToolStripMenuItem_Click"));
                     Assert.Equal("earlier", File.ReadAllText(scan));
-                    Assert.Null(Field<Page>(form, "p"));
+                    Assert.Null(Field<Page>(form, "page"));
                     Assert.Null(previewer.Image);
                     Assert.False(recognize.Enabled);
 
                     Environment.SetEnvironmentVariable("KHMEROCR_SCAN_IMAGE", scanned);
                     Assert.Empty(Click(form, "scanToolStripMenuItem_Click"));
                     Assert.Equal(File.ReadAllBytes(scanned), File.ReadAllBytes(scan));
-                    Assert.NotNull(Field<Page>(form, "p"));
+                    Assert.NotNull(Field<Page>(form, "page"));
                     Assert.Equal(new Size(16, 16), previewer.Image.Size);
                     Assert.True(recognize.Enabled);
                 });

@@ -43,13 +43,13 @@ namespace KhmerOCR
             int status;
             fileName = name;
             fileInfo = new FileInfo(name);
-            Page page = new Page(name, FrameSizeX, FrameSizeY, prerequisite, toolStripStatusLabel1, &status);
+            Page opened = new Page(name, FrameSizeX, FrameSizeY, prerequisite, toolStripStatusLabel1, &status);
             if (status != 1)
             {
                 MessageBox.Show("This file is not a monochrome bitmap.", "Khmer OCR", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 return;
             }
-            p = page;
+            page = opened;
             ImagePreviewer.Image = Image.FromStream(new MemoryStream(File.ReadAllBytes(name)));
             SetStatusOnPreviewChanged(false);
         }

@@ -16,7 +16,7 @@ namespace KhmerOCR
     {
         private string fileName;
         private FileInfo fileInfo;
-        private Page p;
+        private Page page;
         private int FrameSizeX;
         private int FrameSizeY;
         private Prerequisite prerequisite;
@@ -129,7 +129,7 @@ namespace KhmerOCR
             try
             {
                 InitializeComponent();
-                InitializeBackgoundWorker();
+                InitializeBackgroundWorker();
                 // Export, Clear and Select All start disabled because the output box is empty;
                 // rtbOutput_TextChanged turns them on once text arrives.
                 disableComponents();
@@ -147,10 +147,9 @@ namespace KhmerOCR
 
         private void DisposeComponents()
         {
-            IContainer container = components;
-            if (container != null)
+            if (components != null)
             {
-                container.Dispose();
+                components.Dispose();
             }
         }
 
@@ -1089,7 +1088,7 @@ namespace KhmerOCR
         /// Handlers are attached here rather than in InitializeComponent; it must run before any
         /// call to RunWorkerAsync, or the work and the completion would never be handled.
         /// </summary>
-        private void InitializeBackgoundWorker()
+        private void InitializeBackgroundWorker()
         {
             backgroundWorker1.DoWork += new System.ComponentModel.DoWorkEventHandler(backgroundWorker1_DoWork);
             backgroundWorker1.RunWorkerCompleted += new System.ComponentModel.RunWorkerCompletedEventHandler(backgroundWorker1_RunWorkerCompleted);
@@ -1103,69 +1102,67 @@ namespace KhmerOCR
         /// </summary>
         private void Deinitializing()
         {
-            string path = Application.StartupPath + @"\Recognizers\Data";
-            string str3 = Application.StartupPath + @"\Recognizers\HTK\Lab";
-            if (Directory.Exists(path))
+            string dataPath = Application.StartupPath + @"\Recognizers\Data";
+            string labPath = Application.StartupPath + @"\Recognizers\HTK\Lab";
+            if (Directory.Exists(dataPath))
             {
-                Directory.Delete(path, true);
+                Directory.Delete(dataPath, true);
             }
-            if (Directory.Exists(str3))
+            if (Directory.Exists(labPath))
             {
-                Directory.Delete(str3, true);
+                Directory.Delete(labPath, true);
             }
-            string str = Application.StartupPath + @"\Recognizers\Clean.bmp";
-            if (File.Exists(str))
+            string cleanFile = Application.StartupPath + @"\Recognizers\Clean.bmp";
+            if (File.Exists(cleanFile))
             {
-                File.Delete(str);
+                File.Delete(cleanFile);
             }
-            string str2 = Application.StartupPath + @"\Recognizers\Scan.bmp";
-            if (File.Exists(str2))
+            string scanFile = Application.StartupPath + @"\Recognizers\Scan.bmp";
+            if (File.Exists(scanFile))
             {
-                File.Delete(str2);
+                File.Delete(scanFile);
             }
-            IDisposable disposable = p;
+            if (page != null)
+            {
+                page.Dispose();
+            }
+            IDisposable disposable = prerequisite.Code as IDisposable;
             if (disposable != null)
             {
                 disposable.Dispose();
             }
-            IDisposable disposable2 = prerequisite.Code as IDisposable;
-            if (disposable2 != null)
+            disposable = prerequisite.Elim as IDisposable;
+            if (disposable != null)
             {
-                disposable2.Dispose();
+                disposable.Dispose();
             }
-            IDisposable disposable12 = prerequisite.Elim as IDisposable;
-            if (disposable12 != null)
+            disposable = prerequisite.IdDescription as IDisposable;
+            if (disposable != null)
             {
-                disposable12.Dispose();
+                disposable.Dispose();
             }
-            IDisposable disposable11 = prerequisite.IdDescription as IDisposable;
-            if (disposable11 != null)
+            disposable = prerequisite.Verif as IDisposable;
+            if (disposable != null)
             {
-                disposable11.Dispose();
-            }
-            IDisposable disposable10 = prerequisite.Verif as IDisposable;
-            if (disposable10 != null)
-            {
-                disposable10.Dispose();
+                disposable.Dispose();
             }
             // ParentSupport is cleared before the prerequisite object itself is disposed.
             prerequisite.ParentSupport = null;
-            IDisposable disposable9 = prerequisite as IDisposable;
-            if (disposable9 != null)
+            disposable = prerequisite as IDisposable;
+            if (disposable != null)
             {
-                disposable9.Dispose();
+                disposable.Dispose();
             }
-            IDisposable disposable13 = printDoc;
-            if (disposable13 != null)
+            if (printDoc != null)
             {
-                disposable13.Dispose();
+                printDoc.Dispose();
             }
         }
 
         /// <summary>
         /// Reads a tab-separated key/value file and skips leading lines that start with '#'. An
         /// empty file gives an empty table. Hashtable.Add throws on a repeated key, and a data line
-        /// without a tab throws when strArray[1] is read.
+        /// without a tab throws when fields[1] is read.
         /// </summary>
         private Hashtable GetContent(string path)
         {
@@ -1173,18 +1170,18 @@ namespace KhmerOCR
             StreamReader reader = new StreamReader(File.Open(path, FileMode.Open));
             if (reader.Peek() != -1)
             {
-                string str = reader.ReadLine();
+                string line = reader.ReadLine();
                 if (reader.Peek() != -1)
                 {
                     while (true)
                     {
-                        // str[0] throws on an empty line, so blank lines are not allowed among the
+                        // line[0] throws on an empty line, so blank lines are not allowed among the
                         // leading comment lines.
-                        if (str[0].ToString() != "#")
+                        if (line[0].ToString() != "#")
                         {
                             break;
                         }
-                        str = reader.ReadLine();
+                        line = reader.ReadLine();
                         if (reader.Peek() == -1)
                         {
                             break;
@@ -1195,10 +1192,10 @@ namespace KhmerOCR
                 {
                     do
                     {
-                        str = reader.ReadLine();
+                        line = reader.ReadLine();
                         char[] separator = new char[] { '\t' };
-                        string[] strArray = str.Split(separator);
-                        hashtable.Add(strArray[0], strArray[1]);
+                        string[] fields = line.Split(separator);
+                        hashtable.Add(fields[0], fields[1]);
                     }
                     while (reader.Peek() != -1);
                 }
@@ -1403,7 +1400,7 @@ namespace KhmerOCR
                     toolStripButtonRecognize.Enabled = false;
                     recognizeToolStripMenuItem.Enabled = false;
                     Cursor = Cursors.WaitCursor;
-                    p.SendStopSignal();
+                    page.SendStopSignal();
                 }
                 else
                 {
@@ -1421,24 +1418,24 @@ namespace KhmerOCR
         /// </summary>
         private unsafe void backgroundWorker1_DoWork(object sender, DoWorkEventArgs e)
         {
-            p.SetProgressHandler(sender as System.ComponentModel.BackgroundWorker);
-            if (p.ContainNoise())
+            page.SetProgressHandler(sender as System.ComponentModel.BackgroundWorker);
+            if (page.ContainNoise())
             {
                 // A noisy image is cleaned first and written to Clean.bmp. The preview is then
                 // reloaded from that file so it shows the image that is actually recognised.
                 // Deinitializing deletes that file on exit.
-                p.Clean();
-                string str = Application.StartupPath + @"\Recognizers\Clean.bmp";
-                p.MakeFile(this.stringToChar(str), "BMP");
-                Invoke((MethodInvoker) delegate { ImagePreviewer.Image = Image.FromStream(new MemoryStream(File.ReadAllBytes(str))); });
+                page.Clean();
+                string cleanFile = Application.StartupPath + @"\Recognizers\Clean.bmp";
+                page.MakeFile(this.stringToChar(cleanFile), "BMP");
+                Invoke((MethodInvoker) delegate { ImagePreviewer.Image = Image.FromStream(new MemoryStream(File.ReadAllBytes(cleanFile))); });
             }
             // Segment returns the number of lines. Each line is then segmented on its own before
             // recognition.
-            int lineCount = p.Segment();
+            int lineCount = page.Segment();
             int[] lineSegments = new int[lineCount];
             for (int index = 0; index < lineCount; index++)
             {
-                lineSegments[index] = p.getLineData(index).Segment();
+                lineSegments[index] = page.getLineData(index).Segment();
             }
             // The Stop captions are set only after segmentation, so stopping is offered just
             // during Recognize.
@@ -1450,7 +1447,7 @@ namespace KhmerOCR
                 toolStripButtonRecognize.Enabled = true;
                 Cursor = Cursors.Default;
             });
-            p.Recognize();
+            page.Recognize();
         }
 
         /// <summary>
@@ -1482,7 +1479,7 @@ namespace KhmerOCR
             {
                 rtbOutput.Text = "";
             }
-            rtbOutput.Text = p.GetFullText();
+            rtbOutput.Text = page.GetFullText();
             SetComponentStatus(true);
         }
 
@@ -1501,30 +1498,30 @@ namespace KhmerOCR
         /// </summary>
         private void toMSWord2003docToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            object obj2 = null;
+            object missing = null;
             saveFileDialog1.FileName = "";
             saveFileDialog1.Filter = "Word Document (*.doc)|*.doc";
             saveFileDialog1.ShowDialog(this);
             if (!string.IsNullOrEmpty(saveFileDialog1.FileName))
             {
                 // Missing.Value fills every optional COM parameter so that Word uses its defaults.
-                obj2 = Missing.Value;
-                Word.ApplicationClass class2 = new Word.ApplicationClass();
-                Word.DocumentClass document1 = class2.Documents.Add(ref obj2, ref obj2, ref obj2, ref obj2) as Word.DocumentClass;
+                missing = Missing.Value;
+                Word.ApplicationClass word = new Word.ApplicationClass();
+                Word.DocumentClass document = word.Documents.Add(ref missing, ref missing, ref missing, ref missing) as Word.DocumentClass;
                 // The font is set on the range of the new document before any text is typed, so
                 // the typed text takes the output box's font name and size.
-                Word.Range range1 = document1.Range(ref obj2, ref obj2);
-                range1.Font.Name = rtbOutput.Font.Name;
-                range1.Font.Size = rtbOutput.Font.Size;
+                Word.Range range = document.Range(ref missing, ref missing);
+                range.Font.Name = rtbOutput.Font.Name;
+                range.Font.Size = rtbOutput.Font.Size;
                 // TypeText writes at the current selection, which is the start of the document
                 // just added.
-                class2.Selection.TypeText(rtbOutput.Text);
-                object obj3 = saveFileDialog1.FileName;
-                document1.SaveAs(ref obj3, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2, ref obj2);
+                word.Selection.TypeText(rtbOutput.Text);
+                object documentName = saveFileDialog1.FileName;
+                document.SaveAs(ref documentName, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing, ref missing);
                 try
                 {
-                    document1.Close(ref obj2, ref obj2, ref obj2);
-                    class2.Quit(ref obj2, ref obj2, ref obj2);
+                    document.Close(ref missing, ref missing, ref missing);
+                    word.Quit(ref missing, ref missing, ref missing);
                 }
                 catch (Exception)
                 {
@@ -1555,16 +1552,16 @@ namespace KhmerOCR
                     // characters.
                     FileStream stream = new FileStream(saveFileDialog1.FileName, FileMode.Create);
                     StreamWriter writer = new StreamWriter(stream);
-                    string text1 = rtbOutput.Text;
-                    while (index < text1.Length)
+                    string text = rtbOutput.Text;
+                    while (index < text.Length)
                     {
-                        if (text1[index].ToString().Equals("\n"))
+                        if (text[index].ToString().Equals("\n"))
                         {
                             writer.Write(writer.NewLine);
                         }
                         else
                         {
-                            writer.Write(text1[index].ToString());
+                            writer.Write(text[index].ToString());
                         }
                         index++;
                     }
@@ -1640,19 +1637,19 @@ namespace KhmerOCR
         /// </summary>
         private void rtbOutput_SelectionChanged(object sender, EventArgs e)
         {
-            bool flag = false;
+            bool textSelected = false;
             if (!string.IsNullOrEmpty(rtbOutput.SelectedText))
             {
-                flag = true;
+                textSelected = true;
             }
-            cutToolStripMenuItem.Enabled = flag;
-            copyToolStripMenuItem.Enabled = flag;
-            deleteToolStripMenuItem.Enabled = flag;
-            toolStripButtonCut.Enabled = flag;
-            toolStripButtonCopy.Enabled = flag;
-            toolStripMenuItemInCMSCut.Enabled = flag;
-            toolStripMenuItemInCMSCopy.Enabled = flag;
-            toolStripMenuItemInCMSDelete.Enabled = flag;
+            cutToolStripMenuItem.Enabled = textSelected;
+            copyToolStripMenuItem.Enabled = textSelected;
+            deleteToolStripMenuItem.Enabled = textSelected;
+            toolStripButtonCut.Enabled = textSelected;
+            toolStripButtonCopy.Enabled = textSelected;
+            toolStripMenuItemInCMSCut.Enabled = textSelected;
+            toolStripMenuItemInCMSCopy.Enabled = textSelected;
+            toolStripMenuItemInCMSDelete.Enabled = textSelected;
         }
 
         private void cutToolStripMenuItem_Click(object sender, EventArgs e)
@@ -1735,9 +1732,8 @@ namespace KhmerOCR
 
         private void pageSetupToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            TextPrintDocument document = new TextPrintDocument(rtbOutput.Text, rtbOutput.Font);
-            printDoc = document;
-            pageSetupDialog1.Document = document;
+            printDoc = new TextPrintDocument(rtbOutput.Text, rtbOutput.Font);
+            pageSetupDialog1.Document = printDoc;
             pageSetupDialog1.ShowDialog(this);
         }
 
@@ -1763,32 +1759,14 @@ namespace KhmerOCR
         /// </summary>
         private void TextBoxToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            byte num;
-            if (TextBoxToolStripMenuItem.Checked)
-            {
-                num = 0;
-            }
-            else
-            {
-                num = 1;
-            }
-            TextBoxToolStripMenuItem.Checked = 1 == num;
+            TextBoxToolStripMenuItem.Checked = !TextBoxToolStripMenuItem.Checked;
             ImagePreviewer.Refresh();
         }
 
         private void TextBoxToolStripMenuItem_CheckedChanged(object sender, EventArgs e)
         {
-            byte num;
-            if (TextBoxToolStripMenuItem.Checked)
-            {
-                num = 0;
-            }
-            else
-            {
-                num = 1;
-            }
             // Unchecked collapses the text panel, so the image preview takes the whole width.
-            splitContainer1.Panel2Collapsed = 1 == num;
+            splitContainer1.Panel2Collapsed = !TextBoxToolStripMenuItem.Checked;
         }
 
         private void deleteToolStripMenuItem_Click(object sender, EventArgs e)
@@ -1853,9 +1831,9 @@ namespace KhmerOCR
         /// Disposes the designer container first. The finally block makes sure the base form is
         /// disposed even if that throws.
         /// </summary>
-        protected override void Dispose(bool b)
+        protected override void Dispose(bool disposing)
         {
-            if (b)
+            if (disposing)
             {
                 try
                 {
