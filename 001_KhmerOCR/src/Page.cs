@@ -89,15 +89,13 @@ public partial class Page : IDisposable {
 		short[] ch;
 
 		j = 0;
-		Line lineData2;
 
 		// j is the character index inside line lineIndex. It wraps to 0 and moves to the next line
 		// when it reaches that line's character count.
 		for (i = 0; i < IDs.Length; i++) {
 			Validate(ref IDs[i], lineData[lineIndex].GetCharacterData(j).GetWidth());
 			j++;
-			lineData2 = lineData[lineIndex];
-			if (j == lineData2.GetNumberOfCharacter()) {
+			if (j == lineData[lineIndex].GetNumberOfCharacter()) {
 				j = 0;
 				lineIndex++;
 			}
@@ -218,8 +216,7 @@ public partial class Page : IDisposable {
 									}
 								}
 								else {
-									string srm = ":";
-									FullText += srm;
+									FullText += ":";
 								}
 							}
 							else {
@@ -309,9 +306,8 @@ public partial class Page : IDisposable {
 					}
 				}
 				numberOfCharacterInaLine++;
-				lineData2 = lineData[lineIndex];
 				// No newline is added after the last line.
-				if (numberOfCharacterInaLine == lineData2.GetNumberOfCharacter() && lineIndex < lineData.Length - 1) {
+				if (numberOfCharacterInaLine == lineData[lineIndex].GetNumberOfCharacter() && lineIndex < lineData.Length - 1) {
 					FullText += "\n";
 					numberOfCharacterInaLine = 0;
 					lineIndex++;
@@ -570,7 +566,7 @@ public partial class Page : IDisposable {
 		int nLine = 0;
 		int ImmediateUpper;
 		int ImmediateLower;
-		int temp;
+		int lowerOverlap;
 		int count = 0;
 		Box croTemp;
 
@@ -579,15 +575,15 @@ public partial class Page : IDisposable {
 			LineData = lineData[i];
 
 			// Resize to fit to the width
-			int num = LineData.GetNumberOfCharacter() + (nColumn - IDs.Length);
+			int excess = LineData.GetNumberOfCharacter() + (nColumn - IDs.Length);
 			int numberOfColumn;
 			// The slice is clipped to the IDs left. With 10 IDs, 8 already taken and a line of 5
-			// characters, num is 3 and only 2 are taken.
-			if (num < 0) {
+			// characters, excess is 3 and only 2 are taken.
+			if (excess < 0) {
 				numberOfColumn = LineData.GetNumberOfCharacter();
 			}
 			else {
-				numberOfColumn = LineData.GetNumberOfCharacter() - num;
+				numberOfColumn = LineData.GetNumberOfCharacter() - excess;
 			}
 
 			tempID = new string[numberOfColumn];
@@ -600,7 +596,7 @@ public partial class Page : IDisposable {
 
 				ImmediateUpper = -1;
 				ImmediateLower = 0;
-				temp = -1;
+				lowerOverlap = -1;
 				switch (GetIDType(tempID[k])) {
 
 					// CRO
@@ -613,29 +609,29 @@ public partial class Page : IDisposable {
 
 							int y1 = LineData.GetCharacterData(k).GetY1();
 							int y2 = LineData.GetCharacterData(k).GetY2();
-							int i2 = k - 1;
-							int y3 = (i2 >= 0) ? LineData.GetCharacterData(i2).GetY1() : 0;
-							int y4 = (i2 >= 0) ? LineData.GetCharacterData(i2).GetY2() : 0;
-							bool flag = false;
+							int neighbour = k - 1;
+							int neighbourY1 = (neighbour >= 0) ? LineData.GetCharacterData(neighbour).GetY1() : 0;
+							int neighbourY2 = (neighbour >= 0) ? LineData.GetCharacterData(neighbour).GetY2() : 0;
+							bool overlaps = false;
 
-							for (int j = y1; (j < y2) && !flag; j++) {
-								if ((y3 < j) && (j < y4)) {
-									flag = true;
+							for (int j = y1; (j < y2) && !overlaps; j++) {
+								if ((neighbourY1 < j) && (j < neighbourY2)) {
+									overlaps = true;
 								}
 							}
 
-							if ((k < numberOfColumn - 1) && !flag) {
-								i2 = k + 1;
-								y3 = LineData.GetCharacterData(i2).GetY1();
-								y4 = LineData.GetCharacterData(i2).GetY2();
-								for (int j = y1; (j < y2) && !flag; j++) {
-									if ((y3 < j) && (j < y4)) {
-										flag = true;
+							if ((k < numberOfColumn - 1) && !overlaps) {
+								neighbour = k + 1;
+								neighbourY1 = LineData.GetCharacterData(neighbour).GetY1();
+								neighbourY2 = LineData.GetCharacterData(neighbour).GetY2();
+								for (int j = y1; (j < y2) && !overlaps; j++) {
+									if ((neighbourY1 < j) && (j < neighbourY2)) {
+										overlaps = true;
 									}
 								}
 							}
 
-							if (flag) {
+							if (overlaps) {
 								if (string.Compare(tempID[k], "h019") == 0) {
 									tempID[k] = "e001";
 								}
@@ -684,20 +680,20 @@ public partial class Page : IDisposable {
 								if (j < tempID.Length) {
 									LineData = lineData[i];
 									if (LineData.GetCharacterData(k).GetY2() > LineData.GetCharacterData(j).GetY1()) {
-										temp = GetNumberOfOverlappingPixels(LineData.GetCharacterData(k),LineData.GetCharacterData(j));
+										lowerOverlap = GetNumberOfOverlappingPixels(LineData.GetCharacterData(k),LineData.GetCharacterData(j));
 										ImmediateLower = j;
 									}
 									else {
-										temp = -1;
+										lowerOverlap = -1;
 									}
 								}
 							}
 						}
 
-						if ((ImmediateUpper != -1) || (temp != -1)) {
+						if ((ImmediateUpper != -1) || (lowerOverlap != -1)) {
 							// A swap happens only when the lower overlap is larger. An upper
 							// overlap of -1 means none, so any lower overlap, even 0 pixels, wins.
-							if (temp > ImmediateUpper) {
+							if (lowerOverlap > ImmediateUpper) {
 								string tempStr = tempID[k];
 								tempID[k] = tempID[ImmediateLower];
 								tempID[ImmediateLower] = tempStr;
@@ -744,16 +740,16 @@ public partial class Page : IDisposable {
 							LineData = lineData[i];
 
 							if (LineData.GetCharacterData(k).GetY2() > LineData.GetCharacterData(next).GetY1()) {
-								temp = GetNumberOfOverlappingPixels(LineData.GetCharacterData(k),LineData.GetCharacterData(next));
+								lowerOverlap = GetNumberOfOverlappingPixels(LineData.GetCharacterData(k),LineData.GetCharacterData(next));
 								ImmediateLower = next;
 							}
 							else {
-								temp = -1;
+								lowerOverlap = -1;
 							}
 						}
 
-						if ((ImmediateUpper != -1) || (temp != -1)) {
-							if (temp > ImmediateUpper) {
+						if ((ImmediateUpper != -1) || (lowerOverlap != -1)) {
+							if (lowerOverlap > ImmediateUpper) {
 								string tempStr = tempID[k];
 								tempID[k] = tempID[ImmediateLower];
 								tempID[ImmediateLower] = tempStr;
@@ -777,14 +773,12 @@ public partial class Page : IDisposable {
 
 			nLine++;
 
-			int nCharacterInaLine;
-			float n2;
-			nCharacterInaLine = numberOfLines;
+			float progress;
 			// Integer division on numberOfLines. With 250 lines this gives (nLine - 2) / 248, so
 			// the last line reports 100. Below 100 lines it is nLine / numberOfLines.
-			n2 = ((float) (nLine - nCharacterInaLine/100)) / ((float) (nCharacterInaLine - nCharacterInaLine/100));
+			progress = ((float) (nLine - numberOfLines/100)) / ((float) (numberOfLines - numberOfLines/100));
 
-			ProgressWorker.ReportProgress((int) (n2 * 100d));
+			ProgressWorker.ReportProgress((int) (progress * 100d));
 
 			// A slice that took every ID means the IDs are exhausted.
 			if (numberOfColumn == IDs.Length) {
@@ -801,7 +795,7 @@ public partial class Page : IDisposable {
 	protected int GetNumberOfOverlappingPixels(Box LargerShape, Box SmallerShape) {
 
 		int counter = 0;
-		int p = LargerShape.GetY2() - LargerShape.GetY1();
+		int largerHeight = LargerShape.GetY2() - LargerShape.GetY1();
 
 		unsafe {
 			int* largeInt;
@@ -809,40 +803,38 @@ public partial class Page : IDisposable {
 			int j;
 			int* smallInt;
 			// Collect y location of larger and smaller shape
-			largeInt = (int*) Marshal.AllocHGlobal(p * 4).ToPointer();
+			largeInt = (int*) Marshal.AllocHGlobal(largerHeight * 4).ToPointer();
 
-			int num = SmallerShape.GetY2() - SmallerShape.GetY1();
-			smallInt = (int*) Marshal.AllocHGlobal(num * 4).ToPointer();
+			int smallerHeight = SmallerShape.GetY2() - SmallerShape.GetY1();
+			smallInt = (int*) Marshal.AllocHGlobal(smallerHeight * 4).ToPointer();
 
 			for (i = 0; i < (LargerShape.GetY2() - LargerShape.GetY1()); i++) {
-				*((int*)((byte*)largeInt + (i * 4))) = LargerShape.GetY1() + i;
+				largeInt[i] = LargerShape.GetY1() + i;
 			}
 
 			for (i = 0; i < (SmallerShape.GetY2() - SmallerShape.GetY1()); i++) {
-				*((int*)((byte*)smallInt + (i * 4))) = SmallerShape.GetY1() + i;
+				smallInt[i] = SmallerShape.GetY1() + i;
 			}
 
 			// Determine the overlapping pixels
 			i = 0;
-			int num2 = SmallerShape.GetY2() - SmallerShape.GetY1();
-			if (0 < num2) {
+			if (0 < smallerHeight) {
 			// If y location of smaller shape is equal to a y location of larger shape, increment the counter
 				do {
 					j = 0;
-					int num3 = LargerShape.GetY2() - LargerShape.GetY1();
-					if (0 < num3) {
-						int num4 = *((int*)((byte*)smallInt + (i * 4)));
+					if (0 < largerHeight) {
+						int y = smallInt[i];
 						do {
-							if (num4 == *((int*)((byte*)largeInt + (j * 4)))) {
+							if (y == largeInt[j]) {
 								counter++;
 							}
 							j++;
 						}
-						while (j < num3);
+						while (j < largerHeight);
 					}
 					i++;
 				}
-				while (i < num2);
+				while (i < smallerHeight);
 			}
 			Marshal.FreeHGlobal((IntPtr) largeInt);
 			Marshal.FreeHGlobal((IntPtr) smallInt);
@@ -866,8 +858,8 @@ public partial class Page : IDisposable {
 		int row_intn;
 		int col_intn;
 		int nRegoin;
-		int num6;
-		int num5;
+		int row_intn_below;
+		int col_intn_right;
 		Box Region = new Box();
 
 		// The bounds found are the first empty row or column on each side, so the box is exclusive
@@ -1005,11 +997,11 @@ public partial class Page : IDisposable {
 			// Intensities are taken one step past the empty border. A non-convex region can still
 			// continue there, so the search repeats.
 			row_intn = RowIntensity(col_start,col_end,line_stret-1,region_number);
-			num6 = RowIntensity(col_start,col_end,line_end+1,region_number);
+			row_intn_below = RowIntensity(col_start,col_end,line_end+1,region_number);
 			col_intn = ColIntensity(line_stret,line_end,col_start-1,region_number);
-			num5 = ColIntensity(line_stret,line_end,col_end+1,region_number);
+			col_intn_right = ColIntensity(line_stret,line_end,col_end+1,region_number);
 		}
-		while ((row_intn != 0) || (num6 != 0) || (col_intn != 0) || (num5 != 0));
+		while ((row_intn != 0) || (row_intn_below != 0) || (col_intn != 0) || (col_intn_right != 0));
 		// Null only when all four bounds are 0.
 		if ((line_stret == 0) && (line_end == 0) && (col_start == 0) && (col_end == 0)) {
 			return null;
@@ -1028,36 +1020,32 @@ public partial class Page : IDisposable {
 		int i;
 		int j;
 
-		int i2 = 0;
+		i = 0;
 		if (0 < TopMargin) {
-			int num = Width;
 			do {
 				j = 0;
-				if (0 < num) {
+				if (0 < Width) {
 					do {
-						Data.Reset(i2, j);
+						Data.Reset(i, j);
 						j++;
-						num = Width;
 					}
-					while (j < num);
+					while (j < Width);
 				}
-				i2++;
+				i++;
 			}
-			while (i2 < TopMargin);
+			while (i < TopMargin);
 		}
 
 		i = BottomMargin;
 		if (i < Height) {
-			int num2 = Width;
 			do {
 				j = 0;
-				if (0 < num2) {
+				if (0 < Width) {
 					do {
 						Data.Reset(i, j);
 						j++;
-						num2 = Width;
 					}
-					while (j < num2);
+					while (j < Width);
 				}
 				i++;
 			}
@@ -1065,16 +1053,14 @@ public partial class Page : IDisposable {
 		}
 		j = 0;
 		if (0 < LeftMargin) {
-			int num3 = Height;
 			do {
 				i = 0;
-				if (0 < num3) {
+				if (0 < Height) {
 					do {
 						Data.Reset(i, j);
 						i++;
-						num3 = Height;
 					}
-					while (i < num3);
+					while (i < Height);
 				}
 				j++;
 			}
@@ -1083,16 +1069,14 @@ public partial class Page : IDisposable {
 
 		j = RightMargin;
 		if (j < Width) {
-			int num4 = Height;
 			do {
 				i = 0;
-				if (0 < num4) {
+				if (0 < Height) {
 					do {
 						Data.Reset(i, j);
 						i++;
-						num4 = Height;
 					}
-					while (i < num4);
+					while (i < Height);
 				}
 				j++;
 			}
@@ -1190,94 +1174,92 @@ public partial class Page : IDisposable {
 			CalculateWidthIntensity();
 			CalculateHeightIntensity();
 
-			int num2;
+			int rowPixels;
 			// Scan through the image beginning from the left
 			int i = 0;
-			int num = 0;
-			int num3 = Width;
-			if (0 < num3) {
-				int* num4 = WidthIntensity;
+			int run = 0;
+			if (0 < Width) {
+				int* column = WidthIntensity;
 				do {
-					int num5 = *num4;
-					if (num5 == 0) {
-						num = 0;
+					int pixels = *column;
+					if (pixels == 0) {
+						run = 0;
 					}
 					else {
-						num = num + 1;
+						run = run + 1;
 					}
-					if (num5 > 10) {
+					if (pixels > 10) {
 						break;
 					}
 					i++;
-					num4 = (int*)((byte*)num4 + 4);
+					column++;
 				}
 				while (i < Width);
 			}
-			LeftMargin = i - num;
+			LeftMargin = i - run;
 
 			// Scan through the image beginning from the right
-			num = 0;
-			i = num3 - 1;
+			run = 0;
+			i = Width - 1;
 			if (i > 0) {
-				int* ni2 = (int*)((byte*)WidthIntensity + (i * 4));
+				int* column = WidthIntensity + i;
 				do {
-					int ss = *ni2;
-					if (ss == 0) {
-						num = 0;
+					int pixels = *column;
+					if (pixels == 0) {
+						run = 0;
 					}
 					else {
-						num = num + 1;
+						run = run + 1;
 					}
-					if (ss > 10) {
+					if (pixels > 10) {
 						break;
 					}
 					i--;
-					ni2 = (int*)((byte*)ni2 - 4);
+					column--;
 				}
 				while (i > 0);
 			}
-			RightMargin = num + i;
+			RightMargin = run + i;
 
 			// Scan through the image beginning from the top
-			num = 0;
+			run = 0;
 			i = 0;
-			int num6 = Height;
-			if (0 < num6) {
-				int* num7 = HeightIntensity;
+			if (0 < Height) {
+				int* row = HeightIntensity;
 				do {
-					int num8 = *num7;
-					if (num8 == 0) {
-						num = 0;
+					int pixels = *row;
+					if (pixels == 0) {
+						run = 0;
 					}
 					else {
-						num = num + 1;
+						run = run + 1;
 					}
-					if (num8 > 6) {
+					if (pixels > 6) {
 						break;
 					}
 					i++;
-					num7 = (int*)((byte*)num7 + 4);
+					row++;
 				}
 				while (i < Height);
 			}
-			TopMargin = i - num;
+			TopMargin = i - run;
 
 			// Scan through the image beginning from the bottom
-			num = 0;
-			for (i = num6 - 1; i > 0; i--)
+			run = 0;
+			for (i = Height - 1; i > 0; i--)
 			{
-				num2 = HeightIntensity[i];
-				if (num2 == 0) {
-					num = 0;
+				rowPixels = HeightIntensity[i];
+				if (rowPixels == 0) {
+					run = 0;
 				}
 				else {
-					num = num + 1;
+					run = run + 1;
 				}
-				if (num2 > 6) {
+				if (rowPixels > 6) {
 					break;
 				}
 			}
-			BottomMargin = i + num + 1;
+			BottomMargin = i + run + 1;
 		}
 
 		return ret;
@@ -1404,10 +1386,10 @@ public partial class Page : IDisposable {
 		int iLoopTemp;
 		if (0 < Height - 1) {
 			do {
-				if (*((int*)((byte*) HeightIntensity + (line_start * 4))) == 0) {
+				if (HeightIntensity[line_start] == 0) {
 					while (line_start < Height - 1) {
 						line_start++;
-						if (*((int*)((byte*) HeightIntensity + (line_start * 4))) != 0) {
+						if (HeightIntensity[line_start] != 0) {
 							break;
 						}
 					}
@@ -1416,7 +1398,7 @@ public partial class Page : IDisposable {
 				if (line_start == iLoopTemp) {
 					break;
 				}
-				j = *((int*)((byte*) HeightIntensity + ( line_start * 4)));
+				j = HeightIntensity[line_start];
 				if (j > 0) {
 					// The band starts one row above its first inked row.
 					low_bound = line_start - 1;
@@ -1424,27 +1406,27 @@ public partial class Page : IDisposable {
 				if (j > 0) {
 					while (line_start < iLoopTemp) {
 						line_start++;
-						if (*((int*)((byte*) HeightIntensity + (line_start * 4))) <= 0) {
+						if (HeightIntensity[line_start] <= 0) {
 							break;
 						}
 					}
 				}
 				temp_line_end = line_start;
 				t_line_start = line_start;
-				if (*((int*)((byte*) HeightIntensity + (line_start * 4))) == 0) {
+				if (HeightIntensity[line_start] == 0) {
 					while (t_line_start < iLoopTemp) {
 						t_line_start++;
-						if (*((int*)((byte*) HeightIntensity + (t_line_start * 4))) != 0) {
+						if (HeightIntensity[t_line_start] != 0) {
 							break;
 						}
 					}
 				}
 				// A blank gap shorter than 7 rows joins the following inked band to this line.
 				if (t_line_start - line_start < 7) {
-					if (*((int*)((byte*) HeightIntensity + (t_line_start * 4))) > 0) {
+					if (HeightIntensity[t_line_start] > 0) {
 						while (t_line_start < iLoopTemp) {
 							t_line_start++;
-							if (*((int*)((byte*) HeightIntensity + (t_line_start * 4))) <= 0) {
+							if (HeightIntensity[t_line_start] <= 0) {
 								break;
 							}
 						}
@@ -1467,16 +1449,13 @@ public partial class Page : IDisposable {
 		}
 
 
-		int num2;
 		if (lineData.Length <= 0) {
-			num2 = 0;
+			numberOfLines = 0;
 		}
 		else {
-			num2 = lineData.Length;
+			numberOfLines = lineData.Length;
 		}
-		int num = num2;
-		numberOfLines = num;
-		return num;
+		return numberOfLines;
 	}
 
 	public int SegmentCharacter(int LineIndex)
@@ -1490,9 +1469,9 @@ public partial class Page : IDisposable {
 		return NumberOfCharacterInaLine;
 	}
 
-	public Line getLineData(int num)
+	public Line getLineData(int index)
 	{
-		return lineData[num];
+		return lineData[index];
 	}
 
 	/// <summary>
@@ -1561,8 +1540,7 @@ public partial class Page : IDisposable {
 		{
 			minLabel = labels[0];
 			int i;
-			int num;
-			for (i = 1, num = len; i < num; i++)
+			for (i = 1; i < len; i++)
 			{
 				int vals = labels[i];
 
@@ -1600,9 +1578,9 @@ public partial class Page : IDisposable {
 	}
 
 	// Disposing data structure sections
-	protected virtual unsafe void Dispose(bool b) {
+	protected virtual unsafe void Dispose(bool disposing) {
 
-		if (b) {
+		if (disposing) {
 
 			Marshal.FreeHGlobal((IntPtr) FileName);
 
