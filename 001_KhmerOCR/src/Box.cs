@@ -134,7 +134,6 @@ public class Box : IDisposable
     /// <summary>
     /// False outside the box, so neighbours of an edge pixel read as blank.
     /// </summary>
-    [return: MarshalAs(UnmanagedType.U1)]
     public unsafe bool GetPixel(int row, int col)
     {
         if (row < 0 || col < 0 || row >= this.Height || col >= this.Width)
@@ -238,7 +237,6 @@ public class Box : IDisposable
         this.Data = null;
     }
 
-    [return: MarshalAs(UnmanagedType.U1)]
     public bool IsFilled()
     {
         return this.filled;
@@ -305,9 +303,9 @@ public class Box : IDisposable
         this.origY2 = y2;
     }
 
-    public void SetFill([MarshalAs(UnmanagedType.U1)] bool b)
+    public void SetFill(bool filled)
     {
-        this.filled = b;
+        this.filled = filled;
     }
 
     public unsafe bool** GetData()
@@ -316,11 +314,11 @@ public class Box : IDisposable
     }
 
     /// <summary>
-    /// Data is freed only on the disposing path, when b is true.
+    /// Data is freed only on the disposing path, when disposing is true.
     /// </summary>
-    protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool b)
+    protected virtual unsafe void Dispose(bool disposing)
     {
-        if (b && this.Data != null)
+        if (disposing && this.Data != null)
         {
             this.FreeData();
         }

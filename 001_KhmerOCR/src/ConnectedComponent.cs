@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.InteropServices;
 
 /// <summary>
 /// Disjoint-set forest over a fixed array of nodes. Element i is nodes[i], and numOfSets counts the
@@ -196,9 +195,9 @@ public class ConnectedComponent : IDisposable
         return this.nodes[index];
     }
 
-    protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool b)
+    protected virtual void Dispose(bool disposing)
     {
-        if (b)
+        if (disposing)
         {
             this.ReleaseNodes();
         }

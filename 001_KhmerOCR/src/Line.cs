@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.InteropServices;
 
 /// <summary>
 /// One text line cut from a page. It labels the line's ink regions and keeps the character boxes
@@ -53,17 +52,17 @@ public class Line : IDisposable
     }
 
     /// <summary>
-    /// Feature vectors of character num, one per frame of FrameSizeX rows by FrameSizeY columns
+    /// Feature vectors of the character at index, one per frame of FrameSizeX rows by FrameSizeY columns
     /// taken from left to right (CalculateFrames gives the count). The pad rows are split above
     /// and below the character, the odd row below, so a negative pad crops it evenly; columns past
     /// its width in the last frame are blank. A vector holds the DCT coefficients (h, w) for h
     /// below 6 and w below 3, in that order: 18 values.
     /// </summary>
-    public unsafe float[][] GetFeatureVectors(int num)
+    public unsafe float[][] GetFeatureVectors(int index)
     {
         const int dctRows = 6;
         const int dctColumns = 3;
-        Box character = this.characterData[num];
+        Box character = this.characterData[index];
         int pad;
         int frames = this.CalculateFrames(character.GetHeight(), character.GetWidth(), this.FrameSizeX, this.FrameSizeY, &pad);
         int top = pad / 2;
@@ -454,8 +453,7 @@ public class Line : IDisposable
     {
         this.Data.SetOrigLocation(x1, x2, y1, y2);
         this.Data.SetData(origData, x1, x2, y1, y2);
-        Box data = this.Data;
-        this.Tree = new ConnectedComponent((data.GetWidth() * data.GetHeight()));
+        this.Tree = new ConnectedComponent(this.Data.GetWidth() * this.Data.GetHeight());
     }
     public void MakeFile(string FileName, string FileType)
     {
@@ -465,18 +463,18 @@ public class Line : IDisposable
     {
         return this.numOfCharacter;
     }
-    public Box GetCharacterData(int num)
+    public Box GetCharacterData(int index)
     {
-        return this.characterData[num];
+        return this.characterData[index];
     }
-    public void SetCharacterData(Box NewData, int num)
+    public void SetCharacterData(Box NewData, int index)
     {
-        this.characterData[num] = null;
-        this.characterData[num] = new Box(NewData);
+        this.characterData[index] = null;
+        this.characterData[index] = new Box(NewData);
     }
-    public void SetLineNumber(int num)
+    public void SetLineNumber(int lineNumber)
     {
-        this.lineNumber = num;
+        this.lineNumber = lineNumber;
     }
     public int GetLineNumber()
     {
@@ -546,9 +544,9 @@ public class Line : IDisposable
         }
         return count;
     }
-    protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool b)
+    protected virtual void Dispose(bool disposing)
     {
-        if (b)
+        if (disposing)
         {
             this.ReleaseResources();
         }
