@@ -51,19 +51,19 @@ public class TextPrintDocument : PrintDocument
 
         Graphics g = e.Graphics;
 
-        float x = (float)(e.MarginBounds.Left);
-        float y = (float)(e.MarginBounds.Top);
+        float x = e.MarginBounds.Left;
+        float y = e.MarginBounds.Top;
         float fontHeight = printFont.GetHeight(g);
         // Only whole lines fit: a 100-unit margin height with 15-unit lines gives 6.67, so six
         // lines are drawn. A line taller than the margin height still gets a page of its own.
         float lineCountPerPage = (float)Math.Max(1.0, Math.Floor(e.MarginBounds.Height / fontHeight));
         int i = 0;
 
-        while (((float)i) < lineCountPerPage &&
+        while (i < lineCountPerPage &&
             this.lineCount < this.lines.Length)
         {
             g.DrawString(this.lines[this.lineCount], printFont,
-                Brushes.Black, x, ((float)i) * fontHeight + y);
+                Brushes.Black, x, i * fontHeight + y);
             this.lineCount++;
             i++;
         }
