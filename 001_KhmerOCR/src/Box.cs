@@ -231,9 +231,9 @@ public class Box : IDisposable
     {
         for (int row = 0; row < this.Height; row++)
         {
-            Module1.delete(this.Data[row]);
+            Marshal.FreeHGlobal((IntPtr) this.Data[row]);
         }
-        Module1.delete(this.Data);
+        Marshal.FreeHGlobal((IntPtr) this.Data);
         this.Data = null;
     }
 
