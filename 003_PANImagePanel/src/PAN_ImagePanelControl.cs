@@ -19,7 +19,7 @@ namespace PAN_ImagePanel
         {
             // Set only after construction finishes, so a throw in between disposes the half-built
             // control.
-            bool flag = false;
+            bool constructed = false;
             try
             {
                 InitializeComponent();
@@ -28,11 +28,11 @@ namespace PAN_ImagePanel
                 this.zoomFactor = 1.0;
                 this.InZoomMode = false;
                 this.Panable = false;
-                flag = true;
+                constructed = true;
             }
             finally
             {
-                if (!flag)
+                if (!constructed)
                 {
                     base.Dispose(true);
                 }
@@ -225,10 +225,10 @@ namespace PAN_ImagePanel
             {
                 // Mouse movement is in screen pixels; dividing by zoomFactor turns it into image
                 // pixels, e.g. 20 px at zoom 2 moves 10.
-                int num = this.StartPoint.X - e.X;
-                int num2 = this.StartPoint.Y - e.Y;
-                this.Position.X += (float) (num / this.zoomFactor);
-                this.Position.Y += (float) (num2 / this.zoomFactor);
+                int deltaX = this.StartPoint.X - e.X;
+                int deltaY = this.StartPoint.Y - e.Y;
+                this.Position.X += (float) (deltaX / this.zoomFactor);
+                this.Position.Y += (float) (deltaY / this.zoomFactor);
                 this.ValidateBoundaries();
                 // Resetting the start point makes each move relative to the last, so deltas do not
                 // accumulate.
@@ -312,14 +312,14 @@ namespace PAN_ImagePanel
         /// Zooms around the centre of the last drawn source rectangle, so the same point stays in
         /// the middle.
         /// </summary>
-        private void Zoom([MarshalAs(UnmanagedType.U1)] bool ZoomIn)
+        private void Zoom([MarshalAs(UnmanagedType.U1)] bool zoomIn)
         {
             if (this.image != null)
             {
                 PointF center = new PointF(0f, 0f);
                 center.X = (float) (this.Position.X + (((double) this.src.Width) / 2.0));
                 center.Y = (float) (this.Position.Y + (((double) this.src.Height) / 2.0));
-                if (ZoomIn)
+                if (zoomIn)
                 {
                     // Steps of 10% rounded to two places; at small factors rounding can stop
                     // change, e.g. 0.05 * 1.1 = 0.055 rounds to 0.06 but 0.05 * 0.9 clamps back to
