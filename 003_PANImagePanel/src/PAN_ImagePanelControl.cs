@@ -87,7 +87,7 @@ namespace PAN_ImagePanel
             Container container = this.components;
             if (container != null)
             {
-                ((IDisposable) container).Dispose();
+                container.Dispose();
             }
         }
 
@@ -128,7 +128,7 @@ namespace PAN_ImagePanel
                 }
                 // The destination is the full client size from the offset, so the source rectangle
                 // sets how far the picture is scaled.
-                this.des = new RectangleF(x, y, (float) this.ClientSize.Width, (float) this.ClientSize.Height);
+                this.des = new RectangleF(x, y, this.ClientSize.Width, this.ClientSize.Height);
                 this.src = new RectangleF(this.Position.X, this.Position.Y, this.DrawingWidth, this.DrawingHeight);
                 g.DrawImage(this.image, this.des, this.src, GraphicsUnit.Pixel);
                 this.raise_IdentifyScrollPosition();
@@ -144,11 +144,11 @@ namespace PAN_ImagePanel
             if (this.image != null)
             {
                 this.InZoomMode = false;
-                double height = (double) this.ClientSize.Height;
-                double width = (double) this.ClientSize.Width;
+                double height = this.ClientSize.Height;
+                double width = this.ClientSize.Width;
                 // The ZoomFactor setter clamps this to 0.05..15, so a very large or small picture
                 // may not fit exactly.
-                this.ZoomFactor = Math.Min((double) (width / ((double) this.image.Width)), (double) (height / ((double) this.image.Height)));
+                this.ZoomFactor = Math.Min(width / this.image.Width, height / this.image.Height);
                 this.Invalidate();
             }
         }
@@ -283,17 +283,17 @@ namespace PAN_ImagePanel
                 {
                     this.Position.X = 0f;
                 }
-                if (this.Position.X > (((float) this.image.Width) - ((float) (this.ClientSize.Width / this.zoomFactor))))
+                if (this.Position.X > (this.image.Width - ((float) (this.ClientSize.Width / this.zoomFactor))))
                 {
-                    this.Position.X = ((float) this.image.Width) - ((float) (this.ClientSize.Width / this.zoomFactor));
+                    this.Position.X = this.image.Width - ((float) (this.ClientSize.Width / this.zoomFactor));
                 }
                 if (this.Position.Y < 0f)
                 {
                     this.Position.Y = 0f;
                 }
-                if (this.Position.Y > (((float) this.image.Height) - ((float) (this.ClientSize.Height / this.zoomFactor))))
+                if (this.Position.Y > (this.image.Height - ((float) (this.ClientSize.Height / this.zoomFactor))))
                 {
-                    this.Position.Y = ((float) this.image.Height) - ((float) (this.ClientSize.Height / this.zoomFactor));
+                    this.Position.Y = this.image.Height - ((float) (this.ClientSize.Height / this.zoomFactor));
                 }
                 // Repeated because the upper clamp goes negative when the visible span exceeds the
                 // picture size.
@@ -317,23 +317,23 @@ namespace PAN_ImagePanel
             if (this.image != null)
             {
                 PointF center = new PointF(0f, 0f);
-                center.X = (float) (this.Position.X + (((double) this.src.Width) / 2.0));
-                center.Y = (float) (this.Position.Y + (((double) this.src.Height) / 2.0));
+                center.X = (float) (this.Position.X + (this.src.Width / 2.0));
+                center.Y = (float) (this.Position.Y + (this.src.Height / 2.0));
                 if (zoomIn)
                 {
                     // Steps of 10% rounded to two places; at small factors rounding can stop
                     // change, e.g. 0.05 * 1.1 = 0.055 rounds to 0.06 but 0.05 * 0.9 clamps back to
                     // 0.05.
-                    this.ZoomFactor = Math.Round((double) (this.ZoomFactor * 1.1), 2);
+                    this.ZoomFactor = Math.Round(this.ZoomFactor * 1.1, 2);
                 }
                 else
                 {
-                    this.ZoomFactor = Math.Round((double) (this.ZoomFactor * 0.9), 2);
+                    this.ZoomFactor = Math.Round(this.ZoomFactor * 0.9, 2);
                 }
                 // Puts the saved centre back in the middle of the new visible span before
                 // clamping.
-                this.Position.X = center.X - ((float) ((((double) this.ClientSize.Width) / this.ZoomFactor) / 2.0));
-                this.Position.Y = center.Y - ((float) ((((double) this.ClientSize.Height) / this.ZoomFactor) / 2.0));
+                this.Position.X = center.X - ((float) ((this.ClientSize.Width / this.ZoomFactor) / 2.0));
+                this.Position.Y = center.Y - ((float) ((this.ClientSize.Height / this.ZoomFactor) / 2.0));
                 this.ValidateBoundaries();
                 // Marks a user zoom so later resizes do not refit it.
                 this.InZoomMode = true;
@@ -348,18 +348,18 @@ namespace PAN_ImagePanel
         public void Zoom([MarshalAs(UnmanagedType.U1)] bool zoomIn, int Value)
         {
             PointF center = new PointF(0f, 0f);
-            center.X = (float) (this.Position.X + (((double) this.src.Width) / 2.0));
-            center.Y = (float) (this.Position.Y + (((double) this.src.Height) / 2.0));
+            center.X = (float) (this.Position.X + (this.src.Width / 2.0));
+            center.Y = (float) (this.Position.Y + (this.src.Height / 2.0));
             if (zoomIn)
             {
-                this.ZoomFactor = Math.Round((double) (((double) Value) * 1.1), 2);
+                this.ZoomFactor = Math.Round(Value * 1.1, 2);
             }
             else
             {
-                this.ZoomFactor = Math.Round((double) (((double) Value) * 0.9), 2);
+                this.ZoomFactor = Math.Round(Value * 0.9, 2);
             }
-            this.Position.X = center.X - ((float) ((((double) this.ClientSize.Width) / this.ZoomFactor) / 2.0));
-            this.Position.Y = center.Y - ((float) ((((double) this.ClientSize.Height) / this.ZoomFactor) / 2.0));
+            this.Position.X = center.X - ((float) ((this.ClientSize.Width / this.ZoomFactor) / 2.0));
+            this.Position.Y = center.Y - ((float) ((this.ClientSize.Height / this.ZoomFactor) / 2.0));
             this.ValidateBoundaries();
         }
 
@@ -406,17 +406,17 @@ namespace PAN_ImagePanel
                     this.Position = new PointF(0f, 0f);
                     this.DrawingWidth = (float) (this.ClientSize.Width / this.zoomFactor);
                     this.DrawingHeight = (float) (this.ClientSize.Height / this.zoomFactor);
-                    RectangleF bounds = new RectangleF(0f, 0f, (float) value.Width, (float) value.Height);
+                    RectangleF bounds = new RectangleF(0f, 0f, value.Width, value.Height);
                     // The picture is copied into a 32-bit premultiplied bitmap, which the control
                     // keeps and draws from.
                     Bitmap bitmap = new Bitmap(value);
                     this.image = bitmap;
                     this.image = bitmap.Clone(bounds, PixelFormat.Format32bppPArgb);
                     bitmap.Dispose();
-                    this.zoomFactor = Math.Min((double) (((double) this.ClientSize.Width) / ((double) this.image.Width)), (double) (((double) this.ClientSize.Height) / ((double) this.image.Height)));
+                    this.zoomFactor = Math.Min((double) this.ClientSize.Width / this.image.Width, (double) this.ClientSize.Height / this.image.Height);
                     this.ActualDisplaySize.Width = (int) (this.image.Width * this.zoomFactor);
                     this.ActualDisplaySize.Height = (int) (this.image.Height * this.zoomFactor);
-                    this.des = new RectangleF((float) ((this.ClientSize.Width - this.ActualDisplaySize.Width) / 2), (float) ((this.ClientSize.Height - this.ActualDisplaySize.Height) / 2), (float) this.ClientSize.Width, (float) this.ClientSize.Height);
+                    this.des = new RectangleF((this.ClientSize.Width - this.ActualDisplaySize.Width) / 2, (this.ClientSize.Height - this.ActualDisplaySize.Height) / 2, this.ClientSize.Width, this.ClientSize.Height);
                     // FitToWindow sets the factor again through the clamping setter and redraws.
                     this.FitToWindow();
                 }
