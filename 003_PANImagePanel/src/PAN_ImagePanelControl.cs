@@ -172,8 +172,7 @@ namespace PAN_ImagePanel
         protected override void OnPaint(PaintEventArgs e)
         {
             // Clearing first removes the previous frame where a centred picture no longer covers.
-            Color backColor = this.BackColor;
-            e.Graphics.Clear(backColor);
+            e.Graphics.Clear(this.BackColor);
             this.DrawImage(e.Graphics);
             base.OnPaint(e);
         }
