@@ -51,7 +51,6 @@ namespace PAN_ImagePanel
                 this.identifyScrollPositionHandler = (IdentifyScrollPositionHandler) Delegate.Remove(this.identifyScrollPositionHandler, value);
         }
 
-        [SpecialName]
         protected void raise_IdentifyScrollPosition()
         {
             // Copying to a local keeps a handler removed on another thread from turning into a
@@ -63,7 +62,7 @@ namespace PAN_ImagePanel
             }
         }
 
-        protected override void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
+        protected override void Dispose(bool disposing)
         {
             if (!disposing)
             {
@@ -311,7 +310,7 @@ namespace PAN_ImagePanel
         /// Zooms around the centre of the last drawn source rectangle, so the same point stays in
         /// the middle.
         /// </summary>
-        private void Zoom([MarshalAs(UnmanagedType.U1)] bool zoomIn)
+        private void Zoom(bool zoomIn)
         {
             if (this.image != null)
             {
