@@ -37,8 +37,8 @@ namespace PAN_ImagePreviewer
         {
             // Visible extent of the panel in image pixels: a 400-pixel-wide panel at ZoomFactor
             // 2.0 shows 200 image pixels, which becomes the horizontal LargeChange.
-            int num3 = (int) (((double) this.ImagePanelControl1.Width) / this.ImagePanelControl1.ZoomFactor);
-            int num4 = (int) (((double) this.ImagePanelControl1.Height) / this.ImagePanelControl1.ZoomFactor);
+            int visibleWidth = (int) (this.ImagePanelControl1.Width / this.ImagePanelControl1.ZoomFactor);
+            int visibleHeight = (int) (this.ImagePanelControl1.Height / this.ImagePanelControl1.ZoomFactor);
             // Read before either bar moves: each bar's ValueChanged sets DrawingPosition from both
             // bars.
             PointF position = this.ImagePanelControl1.DrawingPosition;
@@ -48,27 +48,27 @@ namespace PAN_ImagePreviewer
             this.vScrollBar1.Maximum = this.ImagePanelControl1.Image.Height;
             // When the whole image width fits in the panel there is nothing to scroll, so the bar
             // is disabled and reset to the left edge.
-            if (num3 >= this.ImagePanelControl1.Image.Width)
+            if (visibleWidth >= this.ImagePanelControl1.Image.Width)
             {
                 this.hScrollBar1.Enabled = false;
                 this.hScrollBar1.Value = 0;
             }
             else
             {
-                this.hScrollBar1.LargeChange = num3;
+                this.hScrollBar1.LargeChange = visibleWidth;
                 this.hScrollBar1.Enabled = true;
                 // The bar value follows DrawingPosition, so the bar range is in image pixels and
                 // not screen pixels.
                 this.hScrollBar1.Value = (int) position.X;
             }
-            if (num4 >= this.ImagePanelControl1.Image.Height)
+            if (visibleHeight >= this.ImagePanelControl1.Image.Height)
             {
                 this.vScrollBar1.Enabled = false;
                 this.vScrollBar1.Value = 0;
             }
             else
             {
-                this.vScrollBar1.LargeChange = num4;
+                this.vScrollBar1.LargeChange = visibleHeight;
                 this.vScrollBar1.Enabled = true;
                 this.vScrollBar1.Value = (int) position.Y;
             }
