@@ -81,8 +81,7 @@ namespace PAN_ImagePreviewer
             {
                 // While the scroll bars are shown, the panel gives up the bar thickness on each
                 // side so that it does not lie under them.
-                Size size2 = new Size(base.Width - this.vScrollBar1.Width, base.Height - this.hScrollBar1.Height);
-                size = size2;
+                size = new Size(base.Width - this.vScrollBar1.Width, base.Height - this.hScrollBar1.Height);
             }
             this.ImagePanelControl1.Size = size;
         }
@@ -91,8 +90,7 @@ namespace PAN_ImagePreviewer
         {
             // Both bar events share this handler, and either change moves the view to the current
             // pair of bar values.
-            Point point = new Point(this.hScrollBar1.Value, this.vScrollBar1.Value);
-            this.ImagePanelControl1.DrawingPosition = point;
+            this.ImagePanelControl1.DrawingPosition = new Point(this.hScrollBar1.Value, this.vScrollBar1.Value);
         }
 
         public void Zoom([MarshalAs(UnmanagedType.U1)] bool zoomIn, int Value)
