@@ -41,7 +41,7 @@ namespace Microsoft.Office.Interop.Word
         private Range range = new Range();
         // The whole document is one range, so the font set on it is the font of all the text.
         public Range Range(ref object start, ref object end) { return range; }
-        public void SaveAs(ref object fileName, ref object a, ref object b, ref object c, ref object d, ref object e, ref object f, ref object g, ref object h, ref object i, ref object j, ref object k, ref object l, ref object m, ref object n, ref object o)
+        public void SaveAs(ref object fileName, ref object fileFormat, ref object lockComments, ref object password, ref object addToRecentFiles, ref object writePassword, ref object readOnlyRecommended, ref object embedTrueTypeFonts, ref object saveNativePictureFormat, ref object saveFormsData, ref object saveAsAOCELetter, ref object encoding, ref object insertLineBreaks, ref object allowSubstitutions, ref object lineEnding, ref object addBiDiMarks)
         {
             StringBuilder rtf = new StringBuilder(@"{\rtf1\ansi\deff0{\fonttbl{\f0 " + range.Font.Name + @";}}\f0\fs" + (int)Math.Round(range.Font.Size * 2) + " ");
             foreach (char ch in Text.ToString())
