@@ -6,7 +6,6 @@ namespace PAN_ImagePanel
     using System.Drawing.Drawing2D;
     using System.Drawing.Imaging;
     using System.Runtime.CompilerServices;
-    using System.Runtime.InteropServices;
     using System.Windows.Forms;
 
     /// <summary>
@@ -343,7 +342,7 @@ namespace PAN_ImagePanel
         /// Value is taken as the base factor, so Zoom(true, 2) sets 2.2; it neither invalidates nor
         /// sets zoom mode.
         /// </summary>
-        public void Zoom([MarshalAs(UnmanagedType.U1)] bool zoomIn, int Value)
+        public void Zoom(bool zoomIn, int Value)
         {
             PointF center = new PointF(0f, 0f);
             center.X = (float) (this.Position.X + (this.src.Width / 2.0));

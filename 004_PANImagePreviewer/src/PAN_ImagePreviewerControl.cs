@@ -4,7 +4,6 @@ namespace PAN_ImagePreviewer
     using System;
     using System.ComponentModel;
     using System.Drawing;
-    using System.Runtime.InteropServices;
     using System.Windows.Forms;
 
     public partial class PAN_ImagePreviewerControl : UserControl
@@ -93,7 +92,7 @@ namespace PAN_ImagePreviewer
             this.ImagePanelControl1.DrawingPosition = new Point(this.hScrollBar1.Value, this.vScrollBar1.Value);
         }
 
-        public void Zoom([MarshalAs(UnmanagedType.U1)] bool zoomIn, int Value)
+        public void Zoom(bool zoomIn, int Value)
         {
             this.ImagePanelControl1.Zoom(zoomIn, Value);
         }
