@@ -70,7 +70,6 @@ Public Class ConversionController
             Dim fontName As String
             Dim outputKhmerScriptList As Collection
             Dim khmerSentence As String
-            Dim outputFormatString As FormatString
 
             fontName = inputString.fontName
             fontName = fontName.Substring(0, 2) 'Taking only the first two characters from the font name
@@ -98,8 +97,7 @@ Public Class ConversionController
                 Case Else : Return inputString
             End Select
 
-            outputFormatString = reformKhmerSentence(outputKhmerScriptList)
-            Return outputFormatString
+            Return reformKhmerSentence(outputKhmerScriptList)
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try
@@ -167,11 +165,11 @@ Public Class ConversionController
                 Dim otherVowelOutput As String = ""
                 '*****************************************************************
                 If coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1) IsNot Nothing Then
-                    output = output & ChrW(VariousSignSet.COEUNG) & ChrW(CType(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1), KhmerScript).khmerUnicode)
+                    output = output & ChrW(VariousSignSet.COEUNG) & ChrW(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1).khmerUnicode)
                 End If
                 '*****************************************************************
                 If coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2) IsNot Nothing Then
-                    output = output & ChrW(VariousSignSet.COEUNG) & ChrW(CType(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2), KhmerScript).khmerUnicode)
+                    output = output & ChrW(VariousSignSet.COEUNG) & ChrW(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2).khmerUnicode)
                 End If
                 '*****************************************************************
                 If coreBuffer(ConversionCoreBufferInfo.CONSONANT_SHIFTER) IsNot Nothing Then
@@ -215,7 +213,7 @@ Public Class ConversionController
             If coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2) IsNot Nothing Then
                 type = ConsonantSet.identifyConsonantGroup(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2).khmerUnicode)
                 If type <> 0 Then
-                    cons = creatConsonant(CType(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2), KhmerScript).khmerUnicode, type)
+                    cons = creatConsonant(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2).khmerUnicode, type)
                     Return cons.getZeroNonJoiner(vowelBuffer, coreBuffer(ConversionCoreBufferInfo.CONSONANT_SHIFTER))
                 Else
                     Return ""
@@ -223,15 +221,15 @@ Public Class ConversionController
             ElseIf coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1) IsNot Nothing Then
                 type = ConsonantSet.identifyConsonantGroup(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1).khmerUnicode)
                 If type <> 0 Then
-                    cons = creatConsonant(CType(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1), KhmerScript).khmerUnicode, type)
+                    cons = creatConsonant(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1).khmerUnicode, type)
                     Return cons.getZeroNonJoiner(vowelBuffer, coreBuffer(ConversionCoreBufferInfo.CONSONANT_SHIFTER))
                 Else
                     Return ""
                 End If
             ElseIf coreBuffer(ConversionCoreBufferInfo.CONSONANT) IsNot Nothing Then
-                type = ConsonantSet.identifyConsonantGroup(CType(coreBuffer(ConversionCoreBufferInfo.CONSONANT), KhmerScript).khmerUnicode)
+                type = ConsonantSet.identifyConsonantGroup(coreBuffer(ConversionCoreBufferInfo.CONSONANT).khmerUnicode)
                 If type <> 0 Then
-                    cons = creatConsonant(CType(coreBuffer(ConversionCoreBufferInfo.CONSONANT), KhmerScript).khmerUnicode, type)
+                    cons = creatConsonant(coreBuffer(ConversionCoreBufferInfo.CONSONANT).khmerUnicode, type)
                     Return cons.getZeroNonJoiner(vowelBuffer, coreBuffer(ConversionCoreBufferInfo.CONSONANT_SHIFTER))
                 Else
                     Return ""
@@ -253,21 +251,21 @@ Public Class ConversionController
             If coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2) IsNot Nothing Then
                 type = ConsonantSet.identifyConsonantGroup(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2).khmerUnicode)
                 If type <> 0 Then
-                    Return creatConsonant(CType(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2), KhmerScript).khmerUnicode, type)
+                    Return creatConsonant(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT2).khmerUnicode, type)
                 Else
                     Return Nothing
                 End If
             ElseIf coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1) IsNot Nothing Then
                 type = ConsonantSet.identifyConsonantGroup(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1).khmerUnicode)
                 If type <> 0 Then
-                    Return creatConsonant(CType(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1), KhmerScript).khmerUnicode, type)
+                    Return creatConsonant(coreBuffer(ConversionCoreBufferInfo.SUB_SCRIPT1).khmerUnicode, type)
                 Else
                     Return Nothing
                 End If
             ElseIf coreBuffer(ConversionCoreBufferInfo.CONSONANT) IsNot Nothing Then
-                type = ConsonantSet.identifyConsonantGroup(CType(coreBuffer(ConversionCoreBufferInfo.CONSONANT), KhmerScript).khmerUnicode)
+                type = ConsonantSet.identifyConsonantGroup(coreBuffer(ConversionCoreBufferInfo.CONSONANT).khmerUnicode)
                 If type <> 0 Then
-                    Return creatConsonant(CType(coreBuffer(ConversionCoreBufferInfo.CONSONANT), KhmerScript).khmerUnicode, type)
+                    Return creatConsonant(coreBuffer(ConversionCoreBufferInfo.CONSONANT).khmerUnicode, type)
                 Else
                     Return Nothing
                 End If
@@ -286,12 +284,11 @@ Public Class ConversionController
     ''' </summary>
     Public Function combineVowelBloc(ByVal coreBuffer() As KhmerScript, ByVal vowelBuffer() As KhmerScript) As String
         Dim buffer As String = ""
-        Dim implicitCons_1shifter As String = ""
-        Dim index As Integer = 0
+        Dim implicitShifter As String = ""
         Dim output As String = ""
         Try
-            implicitCons_1shifter = catchImplicitConsonantShifter(coreBuffer, vowelBuffer)
-            output = implicitCons_1shifter
+            implicitShifter = catchImplicitConsonantShifter(coreBuffer, vowelBuffer)
+            output = implicitShifter
             If vowelBuffer(ConversionVowelBufferInfo.WEST_VOWEL) IsNot Nothing Then
                 ' combineWith returns "" when the west vowel forms no combination; the per-slot
                 ' ordering below then takes over.
