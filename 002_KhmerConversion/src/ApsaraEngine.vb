@@ -34,7 +34,7 @@ Public Class ApsaraEngine
             ' Every branch must move i forward by at least one, either here or through the ByRef
             ' index in a helper, or this loop never ends.
             Do While (i < str.Length)
-                Dim kCode As UnicodeWithType = eng.getUnicode(CChar((str(i))))
+                Dim kCode As UnicodeWithType = eng.getUnicode(str(i))
                 ' Codes above LOW_BOUND are ligatures that expand into several parts. The helper
                 ' may swallow one following shifter, and this extra step moves past the ligature
                 ' itself. Example: a ligature at 4 and a shifter at 5 leave i at 5 in the helper
@@ -72,7 +72,7 @@ Public Class ApsaraEngine
                     ' A MUUSIKATOAN or TRIISAP after the ligature is placed between BA and the
                     ' vowel, so the output order differs from the input order.
                     If (i + 1 <= str.Length - 1) Then
-                        Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                        Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                         If (nukCode.code = KhmerConversion.ConsonantShifterSet.MUUSIKATOAN) Or (nukCode.code = KhmerConversion.ConsonantShifterSet.TRIISAP) Then
                             khmerArray.Add(New ConsonantShifter(nukCode.code), , , )
                             i = i + 1
@@ -84,7 +84,7 @@ Public Class ApsaraEngine
                 Case KhmerConversion.SpecialScriptSet.BA_AU
                     khmerArray.Add(New ConsonantMuusikatoan(KhmerConversion.ConsonantSet.BA), , , )
                     If (i + 1 <= str.Length - 1) Then
-                        Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                        Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                         If (nukCode.code = KhmerConversion.ConsonantShifterSet.MUUSIKATOAN) Or (nukCode.code = KhmerConversion.ConsonantShifterSet.TRIISAP) Then
                             khmerArray.Add(New ConsonantShifter(nukCode.code), , , )
                             i = i + 1
@@ -111,7 +111,7 @@ Public Class ApsaraEngine
         Try
             If (khmerUni.code = KhmerConversion.VariousSignSet.YUUKALEAPINTU) Then
                 If (i - 1 >= 0) Then
-                    Dim kCode As UnicodeWithType = eng.getUnicode(CChar((str(i - 1))))
+                    Dim kCode As UnicodeWithType = eng.getUnicode(str(i - 1))
                     If ((kCode.code = 32) Or (str(i - 1) = " ") Or (str(i - 1) = vbTab)) Then 'when " " is followed by "៌" the kCode.code become 32 and if not then it become a big number
                         khmerArray.Add(New VariousSign(KhmerConversion.VariousSignSet.CAMNU_PII_KUUK), , , )
                         i = i + 1
@@ -215,7 +215,7 @@ Public Class ApsaraEngine
     Private Function catchSpecialCaseWithPO(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
             If (i < str.Length - 1) Then
-                Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                 If (nukCode.code = ConsonantSet.THO) And (nukCode.type = KhmerScriptSet.SOUTH_SUBSCRIPT) Then
                     i = i + 2
                     Return New UnicodeWithType(IndependentVowelSet.QAI, KhmerScriptSet.INDEPENDENT_SCRIPT)
@@ -249,7 +249,7 @@ Public Class ApsaraEngine
     Private Function catchSpecialCaseNYO(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
             If (i < str.Length - 1) Then
-                Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
 
                 ' The subscript is consumed only when it is the character "J". Example: AA at 1
                 ' and a subscript at 2 leave i at 3 for "J", and at 2 otherwise.
@@ -302,7 +302,7 @@ Public Class ApsaraEngine
     Private Function catchSpecialCaseWithBA(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
             If (i < str.Length - 1) Then
-                Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                 If (nukCode.code = ConsonantSet.NYO) And (nukCode.type = KhmerScriptSet.SOUTH_SUBSCRIPT) Then
                     i = i + 2
                     Return New UnicodeWithType(IndependentVowelSet.RY, KhmerScriptSet.INDEPENDENT_SCRIPT)
@@ -324,7 +324,7 @@ Public Class ApsaraEngine
     Private Function catchSpecialCaseWithQU(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
             If (i < str.Length - 1) Then
-                Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                 ' Only the code of the next character is tested here, not its type.
                 If (nukCode.code = ConsonantShifterSet.TRIISAP) Then
                     i = i + 2

@@ -32,7 +32,7 @@ Public Class BattSiemEngine
 
             ' Each branch must advance i through the ByRef index, or the loop never ends.
             Do While (i < str.Length)
-                Dim kCode As UnicodeWithType = eng.getUnicode(CChar((str(i))))
+                Dim kCode As UnicodeWithType = eng.getUnicode(str(i))
                 ' The ligature helper steps past a swallowed shifter, and this step passes the
                 ' ligature. Example: a ligature at 4 and a shifter at 5 end with i at 6.
                 If (kCode.code > KhmerConversion.SpecialScriptSet.LOW_BOUND) Then
@@ -63,7 +63,7 @@ Public Class BattSiemEngine
                 Case KhmerConversion.SpecialScriptSet.BA_AA
                     khmerArray.Add(New ConsonantMuusikatoan(KhmerConversion.ConsonantSet.BA), , , )
                     If (i + 1 <= str.Length - 1) Then
-                        Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                        Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                         If (nukCode.code = KhmerConversion.ConsonantShifterSet.MUUSIKATOAN) Or (nukCode.code = KhmerConversion.ConsonantShifterSet.TRIISAP) Then
                             khmerArray.Add(New ConsonantShifter(nukCode.code), , , )
                             i = i + 1
@@ -75,7 +75,7 @@ Public Class BattSiemEngine
                 Case KhmerConversion.SpecialScriptSet.BA_AU
                     khmerArray.Add(New ConsonantMuusikatoan(KhmerConversion.ConsonantSet.BA), , , )
                     If (i + 1 <= str.Length - 1) Then
-                        Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                        Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                         If (nukCode.code = KhmerConversion.ConsonantShifterSet.MUUSIKATOAN) Or (nukCode.code = KhmerConversion.ConsonantShifterSet.TRIISAP) Then
                             khmerArray.Add(New ConsonantShifter(nukCode.code), , , )
                             i = i + 1
@@ -87,7 +87,7 @@ Public Class BattSiemEngine
                 Case KhmerConversion.SpecialScriptSet.BA_MUSIKATOAN_AU
                     khmerArray.Add(New ConsonantMuusikatoan(KhmerConversion.ConsonantSet.BA), , , )
                     If (i + 1 <= str.Length - 1) Then
-                        Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                        Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                         If (nukCode.code = KhmerConversion.ConsonantShifterSet.MUUSIKATOAN) Or (nukCode.code = KhmerConversion.ConsonantShifterSet.TRIISAP) Then
                             khmerArray.Add(New ConsonantShifter(nukCode.code), , , )
                             i = i + 1
@@ -120,7 +120,7 @@ Public Class BattSiemEngine
         Try
             If (khmerUni.code = KhmerConversion.VariousSignSet.YUUKALEAPINTU) Then
                 If (i - 1 >= 0) Then
-                    Dim kCode As UnicodeWithType = eng.getUnicode(CChar((str(i - 1))))
+                    Dim kCode As UnicodeWithType = eng.getUnicode(str(i - 1))
                     If ((kCode.code = 32) Or (str(i - 1) = " ") Or (str(i - 1) = vbTab)) Then 'when " " is followed by "៌" the kCode.code become 32 and if not then it become a big number
                         khmerArray.Add(New VariousSign(KhmerConversion.VariousSignSet.CAMNU_PII_KUUK), , , )
                         i = i + 1
@@ -221,7 +221,7 @@ Public Class BattSiemEngine
     Private Function catchSpecialCaseWithPO(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
             If (i < str.Length - 1) Then
-                Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                 If (nukCode.code = ConsonantSet.THO) And (nukCode.type = KhmerScriptSet.SOUTH_SUBSCRIPT) Then
                     i = i + 2
                     Return New UnicodeWithType(IndependentVowelSet.QAI, KhmerScriptSet.INDEPENDENT_SCRIPT)
@@ -255,7 +255,7 @@ Public Class BattSiemEngine
     Private Function catchSpecialCaseNYO(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
             If (i < str.Length - 1) Then
-                Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
 
                 ' Only a "J" subscript is consumed as well. AA at 1 and a subscript at 2 leave i
                 ' at 3 for "J", and at 2 otherwise.
@@ -308,7 +308,7 @@ Public Class BattSiemEngine
     Private Function catchSpecialCaseWithBA(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
             If (i < str.Length - 1) Then
-                Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                 If (nukCode.code = ConsonantSet.NYO) And (nukCode.type = KhmerScriptSet.SOUTH_SUBSCRIPT) Then
                     i = i + 2
                     Return New UnicodeWithType(IndependentVowelSet.RY, KhmerScriptSet.INDEPENDENT_SCRIPT)
@@ -333,7 +333,7 @@ Public Class BattSiemEngine
     Private Function catchSpecialCaseWithQU(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
             If (i < str.Length - 1) Then
-                Dim nukCode As UnicodeWithType = eng.getUnicode(CChar((str(i + 1))))
+                Dim nukCode As UnicodeWithType = eng.getUnicode(str(i + 1))
                 If (nukCode.code = ConsonantShifterSet.TRIISAP) Then
                     i = i + 2
                     Return New UnicodeWithType(IndependentVowelSet.QUK, KhmerScriptSet.INDEPENDENT_SCRIPT)
