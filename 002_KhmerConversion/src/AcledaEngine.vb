@@ -249,7 +249,7 @@ Public Class AcledaEngine
                             Return khmerUni
                         End If
 
-                    Case 12295
+                    Case SpecialScriptSet.ILLEGAL_LYY
                         Return New UnicodeWithType(IndependentVowelSet.RYY, KhmerScriptSet.INDEPENDENT_SCRIPT) 'This is kar  MUOY_TO to
 
                     Case Else
@@ -290,7 +290,7 @@ Public Class AcledaEngine
                             Return khmerUni
                         End If
 
-                    Case 12295 'This is for kar MUOY_TO
+                    Case SpecialScriptSet.ILLEGAL_LYY 'This is for kar MUOY_TO
                         Return New UnicodeWithType(IndependentVowelSet.LYY, KhmerScriptSet.INDEPENDENT_SCRIPT)
 
                     Case ConsonantSet.THO

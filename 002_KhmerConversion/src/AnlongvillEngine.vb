@@ -241,7 +241,7 @@ Public Class AnlongvillEngine
                             Return khmerUni
                         End If
 
-                    Case 12295
+                    Case SpecialScriptSet.ILLEGAL_LYY
                         Return New UnicodeWithType(IndependentVowelSet.RYY, KhmerScriptSet.INDEPENDENT_SCRIPT) 'This is kar  MUOY_TO to
 
                     Case Else
@@ -282,7 +282,7 @@ Public Class AnlongvillEngine
                             Return khmerUni
                         End If
 
-                    Case 12295 'This is for kar MUOY_TO
+                    Case SpecialScriptSet.ILLEGAL_LYY 'This is for kar MUOY_TO
                         Return New UnicodeWithType(IndependentVowelSet.LYY, KhmerScriptSet.INDEPENDENT_SCRIPT)
 
                     Case ConsonantSet.THO

@@ -249,7 +249,7 @@ Public Class FKEngine
                             i -= 1
                             Return khmerUni
                         End If
-                    Case 12295
+                    Case SpecialScriptSet.ILLEGAL_LYY
                         Return New UnicodeWithType(IndependentVowelSet.LYY, KhmerScriptSet.INDEPENDENT_SCRIPT)
                     Case ConsonantSet.THO 'PoTho
                         If script.type = KhmerScriptSet.SOUTH_SUBSCRIPT Then

@@ -168,7 +168,7 @@ Public Class LimonEngine
               i -= 1
               Return khmerUni
             End If
-          Case &H3007
+          Case ILLEGAL_LYY
             Return New UnicodeWithType(RYY, INDEPENDENT_SCRIPT)
           Case Else
             i -= 1
@@ -198,7 +198,7 @@ Public Class LimonEngine
               i -= 1
               Return khmerUni
             End If
-          Case &H3007
+          Case ILLEGAL_LYY
             Return New UnicodeWithType(LYY, INDEPENDENT_SCRIPT)
           Case THO
             If nextUni.type = SOUTH_SUBSCRIPT Then
