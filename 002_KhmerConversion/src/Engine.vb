@@ -5,8 +5,6 @@ Public Class Engine
 
     ' To reference PLC dictionary
     Protected dico As FontDictionary
-    Private Const asteriskCode As Integer = 42
-    Private Const independentType As Byte = 3
 
     ''' <summary>
     ''' Fills dico from a mapping file, but only after checkHeader finds the marker line; otherwise
@@ -60,10 +58,10 @@ Public Class Engine
                 If Me.dico.Contains(index) Then
                     Return Me.dico(index)
                 Else
-                    Return New UnicodeWithType(32, independentType) 'khmerExpo has not this char.
+                    Return New UnicodeWithType(32, KhmerScriptSet.INDEPENDENT_SCRIPT) 'khmerExpo has not this char.
                 End If
             Else
-                Return New UnicodeWithType(index, independentType)
+                Return New UnicodeWithType(index, KhmerScriptSet.INDEPENDENT_SCRIPT)
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message)
