@@ -113,7 +113,7 @@ Public Class ABCEngine
           Dim ukbefore As UnicodeWithType = eng.getUnicode(str(i - 1))
           If ukbefore.code = 32 _
               Or str(i - 1) = ChrW(32) _
-              Or str(i - 1) = ChrW(9) Then
+              Or str(i - 1) = ControlChars.Tab Then
             khmerArray.Add(New VariousSign(VariousSignSet.CAMNU_PII_KUUK))
 
             i = i + 1

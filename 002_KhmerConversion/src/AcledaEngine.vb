@@ -96,7 +96,7 @@ Public Class AcledaEngine
 
                     ' A YUUKALEAPINTU at the start of the text, or after a space or tab, becomes
                     ' CAMNU_PII_KUUK. Anywhere else it takes the normal special-case path.
-                    If (preUni.code = 32) OrElse (str(i - 1) = " ") OrElse (str(i - 1) = ChrW(9)) Then
+                    If (preUni.code = 32) OrElse (str(i - 1) = " ") OrElse (str(i - 1) = ControlChars.Tab) Then
                         khmerArray.Add(New VariousSign(VariousSignSet.CAMNU_PII_KUUK))
                     Else
                         Dim changeUni As UnicodeWithType = catchSpecialCases(khmerUni, str, i)

@@ -90,7 +90,7 @@ Public Class AnlongvillEngine
 
                     ' A YUUKALEAPINTU that opens the text or follows a space or tab becomes
                     ' CAMNU_PII_KUUK. Elsewhere it goes through catchSpecialCases.
-                    If (preUni.code = 32) OrElse (str(i - 1) = " ") OrElse (str(i - 1) = ChrW(9)) Then
+                    If (preUni.code = 32) OrElse (str(i - 1) = " ") OrElse (str(i - 1) = ControlChars.Tab) Then
                         khmerArray.Add(New VariousSign(VariousSignSet.CAMNU_PII_KUUK))
                     Else
                         Dim changeUni As UnicodeWithType = catchSpecialCases(khmerUni, str, i)
