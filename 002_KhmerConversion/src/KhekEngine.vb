@@ -32,20 +32,20 @@ Public Class KhekEngine
             ' character they consumed, and Next then moves past that character.
             For i = 0 To str.Length - 1
                 Dim script As KhmerScript
-                Dim dummyUni As UnicodeWithType
+                Dim khmerUni As UnicodeWithType
 
-                dummyUni = eng.getUnicode(str.Chars(i))
+                khmerUni = eng.getUnicode(str.Chars(i))
                 ' Codes above LOW_BOUND are ligature glyphs that expand into several elements.
                 ' ILLEGAL_NYO is held back from this branch so that it reaches
                 ' catchSpecialCases and can pair with a following subscript NYO.
-                If dummyUni.code > SpecialScriptSet.LOW_BOUND And dummyUni.code <> SpecialScriptSet.ILLEGAL_NYO Then
-                    Call writeSpecialScript(dummyUni, str, i, khmerArray)
-                ElseIf dummyUni.type = KhmerScriptSet.INDEPENDENT_SCRIPT Then
-                    Call catchIndependentScriptCase(dummyUni, khmerArray, str, i)
+                If khmerUni.code > SpecialScriptSet.LOW_BOUND And khmerUni.code <> SpecialScriptSet.ILLEGAL_NYO Then
+                    Call writeSpecialScript(khmerUni, str, i, khmerArray)
+                ElseIf khmerUni.type = KhmerScriptSet.INDEPENDENT_SCRIPT Then
+                    Call catchIndependentScriptCase(khmerUni, khmerArray, str, i)
                 Else
                     Dim catchUni As UnicodeWithType
                     ' May merge this character with the ones after it and advance i.
-                    catchUni = catchSpecialCases(dummyUni, str, i)
+                    catchUni = catchSpecialCases(khmerUni, str, i)
                     ' Use Adapter to convert the unicode to desired KhmerScript
                     script = getKhmerScript(catchUni)
                     ' getKhmerScript returns Nothing for an unknown type, and that Nothing is
@@ -130,9 +130,9 @@ Public Class KhekEngine
             If khmerUni.code = VariousSignSet.YUUKALEAPINTU Then
                 ' Proccessing
                 If i - 1 >= 0 Then
-                    Dim strPreCharcater As UnicodeWithType
-                    strPreCharcater = eng.getUnicode(str.Chars(i - 1))
-                    If strPreCharcater.code = &H20 OrElse str.Chars(i - 1) = " "c OrElse str.Chars(i - 1) = ControlChars.Tab Then
+                    Dim prevUni As UnicodeWithType
+                    prevUni = eng.getUnicode(str.Chars(i - 1))
+                    If prevUni.code = &H20 OrElse str.Chars(i - 1) = " "c OrElse str.Chars(i - 1) = ControlChars.Tab Then
                         khmerArray.Add(New VariousSign(VariousSignSet.CAMNU_PII_KUUK))
                     Else
                         'Use Adapter to convert from UniCode to KhmerScript
@@ -190,11 +190,11 @@ Public Class KhekEngine
     ''' </summary>
     Private Function catchIllegalNYO1(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
-            Dim dummyChar1 As UnicodeWithType
+            Dim nextUni As UnicodeWithType
             If i < str.Length - 1 Then
                 i += 1
-                dummyChar1 = eng.getUnicode(str.Chars(i))
-                If Not (dummyChar1.code = ConsonantSet.NYO And dummyChar1.type = KhmerScriptSet.SOUTH_SUBSCRIPT) Then
+                nextUni = eng.getUnicode(str.Chars(i))
+                If Not (nextUni.code = ConsonantSet.NYO And nextUni.type = KhmerScriptSet.SOUTH_SUBSCRIPT) Then
                     ' Case if There is no Couter Pair of Nyo
                     i -= 1
                 End If
@@ -216,15 +216,15 @@ Public Class KhekEngine
     ''' </summary>
     Private Function catchIllegalNYO(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
-            Dim dummyChar1 As UnicodeWithType
+            Dim nextUni As UnicodeWithType
             If i < str.Length - 1 Then
                 i += 1
-                dummyChar1 = eng.getUnicode(str.Chars(i))
+                nextUni = eng.getUnicode(str.Chars(i))
                 If str.Chars(i) = ChrW(239) Then
                     i -= 1
                     Return New UnicodeWithType(ConsonantSet.NYO, KhmerScriptSet.CONSONANT_MUUSIKATOAN)
                 End If
-                If Not (dummyChar1.code = ConsonantSet.NYO And dummyChar1.type = KhmerScriptSet.SOUTH_SUBSCRIPT) Then
+                If Not (nextUni.code = ConsonantSet.NYO And nextUni.type = KhmerScriptSet.SOUTH_SUBSCRIPT) Then
                     ' Case if There is no Couter Pair of Nyo
                     i -= 1
                 End If
@@ -244,12 +244,12 @@ Public Class KhekEngine
     ''' </summary>
     Private Function catchQU6055(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
-            Dim dummyChar As UnicodeWithType
+            Dim nextUni As UnicodeWithType
 
             If i < str.Length - 1 Then
                 i += 1
-                dummyChar = eng.getUnicode(str.Chars(i))
-                If dummyChar.code = ConsonantShifterSet.TRIISAP Then
+                nextUni = eng.getUnicode(str.Chars(i))
+                If nextUni.code = ConsonantShifterSet.TRIISAP Then
                     Return New UnicodeWithType(IndependentVowelSet.QUK, KhmerScriptSet.INDEPENDENT_SCRIPT)
                 Else
                     ' Case if There is no Couter Pair of QU
@@ -272,13 +272,13 @@ Public Class KhekEngine
         Try
 
 
-            Dim dummyChar1 As UnicodeWithType
+            Dim nextUni As UnicodeWithType
             If i < str.Length - 1 Then
                 i += 1
-                dummyChar1 = eng.getUnicode(str.Chars(i))
-                Select Case dummyChar1.code
+                nextUni = eng.getUnicode(str.Chars(i))
+                Select Case nextUni.code
                     Case ConsonantSet.NYO
-                        If dummyChar1.type = KhmerScriptSet.SOUTH_SUBSCRIPT Then
+                        If nextUni.type = KhmerScriptSet.SOUTH_SUBSCRIPT Then
                             Return New UnicodeWithType(IndependentVowelSet.RY, KhmerScriptSet.INDEPENDENT_SCRIPT)
                         Else
                             i -= 1
@@ -303,22 +303,22 @@ Public Class KhekEngine
     ''' </summary>
     Private Function catchPO6038(ByVal khmerUni As UnicodeWithType, ByVal str As String, ByRef i As Long) As UnicodeWithType
         Try
-            Dim dummyChar1 As UnicodeWithType
-            Dim dummyChar2 As UnicodeWithType
-            Dim dummyChar3 As UnicodeWithType
+            Dim nextUni As UnicodeWithType
+            Dim thirdUni As UnicodeWithType
+            Dim fourthUni As UnicodeWithType
             If i < str.Length - 1 Then
                 i += 1
-                dummyChar1 = eng.getUnicode(str.Chars(i))
-                Select Case dummyChar1.code
+                nextUni = eng.getUnicode(str.Chars(i))
+                Select Case nextUni.code
                     Case ConsonantSet.NYO
-                        If dummyChar1.type = KhmerScriptSet.SOUTH_SUBSCRIPT Then
+                        If nextUni.type = KhmerScriptSet.SOUTH_SUBSCRIPT Then
                             Return New UnicodeWithType(IndependentVowelSet.LY, KhmerScriptSet.INDEPENDENT_SCRIPT)
                         Else
                             i -= 1
                             Return khmerUni
                         End If
                     Case ConsonantSet.THO
-                        If dummyChar1.type = KhmerScriptSet.SOUTH_SUBSCRIPT Then
+                        If nextUni.type = KhmerScriptSet.SOUTH_SUBSCRIPT Then
                             Return New UnicodeWithType(IndependentVowelSet.QAI, KhmerScriptSet.INDEPENDENT_SCRIPT)
                         Else
                             i -= 1
@@ -327,16 +327,16 @@ Public Class KhekEngine
                     Case DependentVowelSignSet.SRAK_AA
                         If i < str.Length - 1 Then
                             i += 1
-                            dummyChar2 = eng.getUnicode(str.Chars(i))
-                            Select Case dummyChar2.code
+                            thirdUni = eng.getUnicode(str.Chars(i))
+                            Select Case thirdUni.code
                                 Case VariousSignSet.NIKAHIT
                                     If i < str.Length - 1 Then
                                         i += 1
-                                        dummyChar3 = eng.getUnicode(str.Chars(i))
+                                        fourthUni = eng.getUnicode(str.Chars(i))
                                         ' i is three past PO here. i -= 2 leaves it on
                                         ' SRAK_AA, so PO and AA are used and the NIKAHIT is
                                         ' read again by the caller.
-                                        If dummyChar3.type = KhmerScriptSet.EAST_SUBSCRIPT OrElse dummyChar3.type = KhmerScriptSet.SOUTH_SUBSCRIPT OrElse dummyChar3.type = KhmerScriptSet.EAST_VOWEL OrElse dummyChar3.type = KhmerScriptSet.SOUTH_VOWEL OrElse dummyChar3.type = KhmerScriptSet.NORTH_VOWEL Then
+                                        If fourthUni.type = KhmerScriptSet.EAST_SUBSCRIPT OrElse fourthUni.type = KhmerScriptSet.SOUTH_SUBSCRIPT OrElse fourthUni.type = KhmerScriptSet.EAST_VOWEL OrElse fourthUni.type = KhmerScriptSet.SOUTH_VOWEL OrElse fourthUni.type = KhmerScriptSet.NORTH_VOWEL Then
                                             i -= 2
                                             Return New UnicodeWithType(ConsonantSet.NYO, KhmerScriptSet.CONSONANT_MUUSIKATOAN)
                                         Else
@@ -353,8 +353,8 @@ Public Class KhekEngine
                                     ' unless it is character 239. For example, with PO at 0,
                                     ' AA at 1 and subscript NYO at 2, i ends at 2. With a
                                     ' south vowel at 2 instead, i ends at 1.
-                                    If dummyChar2.type = KhmerScriptSet.EAST_SUBSCRIPT OrElse dummyChar2.type = KhmerScriptSet.SOUTH_SUBSCRIPT OrElse dummyChar2.type = KhmerScriptSet.EAST_VOWEL OrElse dummyChar2.type = KhmerScriptSet.SOUTH_VOWEL OrElse dummyChar2.type = KhmerScriptSet.NORTH_VOWEL Then
-                                        If dummyChar2.code = ConsonantSet.NYO Then
+                                    If thirdUni.type = KhmerScriptSet.EAST_SUBSCRIPT OrElse thirdUni.type = KhmerScriptSet.SOUTH_SUBSCRIPT OrElse thirdUni.type = KhmerScriptSet.EAST_VOWEL OrElse thirdUni.type = KhmerScriptSet.SOUTH_VOWEL OrElse thirdUni.type = KhmerScriptSet.NORTH_VOWEL Then
+                                        If thirdUni.code = ConsonantSet.NYO Then
                                             If str.Chars(i) = ChrW(239) Then
                                                 i -= 1
                                             End If
