@@ -2,8 +2,8 @@
 ''' Holds a piece of legacy-encoded text together with the name of the font it was typed in.
 ''' </summary>
 Public Class FormatString
-    Dim stence As String
-    Dim fN As String
+    Dim _sentence As String
+    Dim _fontName As String
 
     ''' <summary>
     ''' Copies the whole string on each call. An index outside 0 to Length - 1 throws
@@ -11,31 +11,31 @@ Public Class FormatString
     ''' </summary>
     Public Function getCharacter(ByVal index As Integer) As Char
         Dim charArr As Char()
-        charArr = stence.ToCharArray()
+        charArr = _sentence.ToCharArray()
         Return charArr(index)
     End Function
 
     Public Property sentence() As String
         Get
-            Return stence
+            Return _sentence
         End Get
         Set(ByVal Value As String)
-            stence = Value
+            _sentence = Value
         End Set
     End Property
     Public Property fontName() As String
         Get
-            Return fN
+            Return _fontName
         End Get
         Set(ByVal Value As String)
-            fN = Value
+            _fontName = Value
         End Set
     End Property
     Public Sub New(ByVal sentence_ As String, ByVal fontName_ As String)
 
-        stence = sentence_
+        _sentence = sentence_
 
-        fN = fontName_
+        _fontName = fontName_
     End Sub
 
     ''' <summary>
@@ -43,7 +43,7 @@ Public Class FormatString
     ''' null check.
     ''' </summary>
     Public Sub New()
-        stence = ""
-        fN = ""
+        _sentence = ""
+        _fontName = ""
     End Sub
 End Class
