@@ -73,7 +73,6 @@ Public Class Consonant
     Public Function combineCore(ByVal coreBuffer() As KhmerScript) As String
 
         Dim core_ As String = ""
-        Dim i As Integer = 0
 
         Try
             ' The output order is the base consonant, then each subscript as COEUNG plus its
