@@ -1373,7 +1373,7 @@ public partial class Page : IDisposable {
 		int low_bound = 0;
 		int t_line_start;
 		int temp_line_end;
-		int iForVerifyPattern;
+		int newLine;
 		int j = 0;
 
 		// Vertical profiling
@@ -1383,7 +1383,7 @@ public partial class Page : IDisposable {
 		}
 		CalculateHeightIntensity();
 
-		int iLoopTemp;
+		int lastRow;
 		if (0 < Height - 1) {
 			do {
 				if (HeightIntensity[line_start] == 0) {
@@ -1394,8 +1394,8 @@ public partial class Page : IDisposable {
 						}
 					}
 				}
-				iLoopTemp = Height -1;
-				if (line_start == iLoopTemp) {
+				lastRow = Height -1;
+				if (line_start == lastRow) {
 					break;
 				}
 				j = HeightIntensity[line_start];
@@ -1404,7 +1404,7 @@ public partial class Page : IDisposable {
 					low_bound = line_start - 1;
 				}
 				if (j > 0) {
-					while (line_start < iLoopTemp) {
+					while (line_start < lastRow) {
 						line_start++;
 						if (HeightIntensity[line_start] <= 0) {
 							break;
@@ -1414,7 +1414,7 @@ public partial class Page : IDisposable {
 				temp_line_end = line_start;
 				t_line_start = line_start;
 				if (HeightIntensity[line_start] == 0) {
-					while (t_line_start < iLoopTemp) {
+					while (t_line_start < lastRow) {
 						t_line_start++;
 						if (HeightIntensity[t_line_start] != 0) {
 							break;
@@ -1424,7 +1424,7 @@ public partial class Page : IDisposable {
 				// A blank gap shorter than 7 rows joins the following inked band to this line.
 				if (t_line_start - line_start < 7) {
 					if (HeightIntensity[t_line_start] > 0) {
-						while (t_line_start < iLoopTemp) {
+						while (t_line_start < lastRow) {
 							t_line_start++;
 							if (HeightIntensity[t_line_start] <= 0) {
 								break;
@@ -1435,14 +1435,14 @@ public partial class Page : IDisposable {
 					temp_line_end = t_line_start;
 				}
 				// One row below the band is included when the page allows it.
-				if (temp_line_end < iLoopTemp) {
+				if (temp_line_end < lastRow) {
 					temp_line_end++;
 				}
 				if (temp_line_end - low_bound > 0) {
-					iForVerifyPattern = lineData.Length;
-					Array.Resize(ref lineData, iForVerifyPattern + 1);
-					lineData[iForVerifyPattern] = new Line(FrameSizeX,FrameSizeY);
-					lineData[iForVerifyPattern].SetData(Data.GetData(), low_bound, temp_line_end, 0, Width);
+					newLine = lineData.Length;
+					Array.Resize(ref lineData, newLine + 1);
+					lineData[newLine] = new Line(FrameSizeX,FrameSizeY);
+					lineData[newLine].SetData(Data.GetData(), low_bound, temp_line_end, 0, Width);
 				}
 			}
 			while (line_start < Height - 1);
